@@ -160,12 +160,12 @@ Partial Public Class CCDA
             ' Every entry gets this same id root.
             med.id(0).root = "a9ac62b5-c8e7-4ca9-8247-e08d51c846fb"
 
-            med.statusCode = New CDAR2.CS
+            med.statusCode = New CS
             med.statusCode.code = "completed"
 
-            Dim ivlEffectiveTime As New CDAR2.IVL_TS
-            ivlEffectiveTime.Items = New CDAR2.QTY(1) {}
-            Dim effTimeLow As New CDAR2.IVXB_TS
+            Dim ivlEffectiveTime As New IVL_TS
+            ivlEffectiveTime.Items = New QTY(1) {}
+            Dim effTimeLow As New IVXB_TS
             If NKM Then
                 effTimeLow.nullFlavor = "NI"
             Else
@@ -184,20 +184,20 @@ Partial Public Class CCDA
 
             effTimeLow.inclusive = True
             ivlEffectiveTime.Items(0) = effTimeLow
-            Dim effTimeHigh As New CDAR2.IVXB_TS
+            Dim effTimeHigh As New IVXB_TS
             ' The end of the medication period is always written as unknown.
             effTimeHigh.nullFlavor = "UNK"
             effTimeHigh.inclusive = True
             ivlEffectiveTime.Items(1) = effTimeHigh
             ' ItemsElementName runs parallel to Items. Index 0 must be low and index 1 high,
             ' matching the order of the two timestamps above.
-            ivlEffectiveTime.ItemsElementName = New CDAR2.ItemsChoiceType2(1) {}
+            ivlEffectiveTime.ItemsElementName = New ItemsChoiceType2(1) {}
             ivlEffectiveTime.ItemsElementName(0) = Nothing
-            ivlEffectiveTime.ItemsElementName(0) = CDAR2.ItemsChoiceType2.low
+            ivlEffectiveTime.ItemsElementName(0) = ItemsChoiceType2.low
             ivlEffectiveTime.ItemsElementName(1) = Nothing
-            ivlEffectiveTime.ItemsElementName(1) = CDAR2.ItemsChoiceType2.high
+            ivlEffectiveTime.ItemsElementName(1) = ItemsChoiceType2.high
 
-            med.effectiveTime = New CDAR2.SXCM_TS() {New CDAR2.IVL_TS}
+            med.effectiveTime = New SXCM_TS() {New IVL_TS}
             med.effectiveTime(0) = ivlEffectiveTime
 
             ' A route code is written only when the route text and all three code parts are
@@ -259,10 +259,10 @@ Partial Public Class CCDA
                 material.code.displayName = aMedData(i, 2)
             End If
             ' The reference is set even for the placeholder entry, where it points at row "med_0".
-            material.code.originalText = New CDAR2.ED
-            material.code.originalText.reference = New CDAR2.TEL
+            material.code.originalText = New ED
+            material.code.originalText.reference = New TEL
             material.code.originalText.reference.value = "#med_" & i.ToString
-            material.name = New CDAR2.EN()
+            material.name = New EN()
             ' Text has a single slot, which stays Nothing for the placeholder.
             material.name.Text = New String(0) {}
 
@@ -379,7 +379,7 @@ Partial Public Class CCDA
                         c3.code = New CD
                         c3.code.code = "ASSERTION"
                         c3.code.codeSystem = "2.16.840.1.113883.5.4"
-                        c3.value = New CDAR2.CD
+                        c3.value = New CD
 
                         Dim cdValue As New CD
                         If NKM Then

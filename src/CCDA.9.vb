@@ -182,29 +182,29 @@ Partial Public Class CCDA
             act.classCode = Nothing
             act.classCode = POCD_MT000040.x_ActClassDocumentEntryAct.ACT
             act.moodCode = Nothing
-            act.moodCode = POCD_MT000040.x_DocumentEncounterMood.INT
+            act.moodCode = POCD_MT000040.x_DocumentActMood.INT
             ReDim act.templateId(3)
-            act.templateId(0) = New POCD_MT000040.II()
+            act.templateId(0) = New II()
             act.templateId(0).root = "2.16.840.1.113883.10.20.22.4.39"
 
             ReDim act.id(0)
-            act.id(0) = New POCD_MT000040.II
+            act.id(0) = New II
             act.id(0).root = "1.3.6.1.4.1.22812.3.99930.3.4.13.1"
             ' The extension comes from the current time to the second, so every entry written
             ' within the same second shares it.
             act.id(0).extension = Now.ToString("yyyyMMddHHmmsszz") & "-FutureAppointments"
 
-            act.code = New POCD_MT000040.CD()
+            act.code = New CD()
             act.code.nullFlavor = "UNK"
 
-            act.text = New POCD_MT000040.ED
-            act.text.reference = New POCD_MT000040.TEL
+            act.text = New ED
+            act.text.reference = New TEL
             ' This must match the ID given to the description cell with the same row index in the
             ' table loop, with a leading "#". Renaming either side breaks the link from the entry
             ' to the narrative.
             act.text.reference.value = "#AppointmentDescription_" & t.ToString 'AppointmentDateTime_0
 
-            act.effectiveTime = New POCD_MT000040.IVL_TS
+            act.effectiveTime = New IVL_TS
             act.effectiveTime = dateObj
 
             structureBody.component(10).section.entry(iEntCount) = New POCD_MT000040.POCD_MT000040Entry()
@@ -375,11 +375,11 @@ Partial Public Class CCDA
             container.moodCode = Nothing
             container.moodCode = POCD_MT000040.x_DocumentEncounterMood.INT
             ReDim container.templateId(3)
-            container.templateId(0) = New POCD_MT000040.II()
+            container.templateId(0) = New II()
             container.templateId(0).root = "2.16.840.1.113883.10.20.22.4.40"
 
             ReDim container.id(0)
-            container.id(0) = New POCD_MT000040.II
+            container.id(0) = New II
             container.id(0).root = "1.3.6.1.4.1.22812.3.99930.3.3.4"
             container.id(0).extension = Now.ToString("yyyyMMddHHmmsszz") & "-FutureScheduledTests"
 
@@ -395,15 +395,15 @@ Partial Public Class CCDA
             obs.moodCode = Nothing
             obs.moodCode = POCD_MT000040.x_DocumentEncounterMood.INT
             ReDim obs.templateId(3)
-            obs.templateId(0) = New POCD_MT000040.II()
+            obs.templateId(0) = New II()
             obs.templateId(0).root = "2.16.840.1.113883.10.20.22.4.49"
 
             ReDim obs.id(0)
-            obs.id(0) = New POCD_MT000040.II
+            obs.id(0) = New II
             obs.id(0).root = "1.3.6.1.4.1.22812.3.99930.3.3.4"
             obs.id(0).extension = Now.ToString("yyyyMMddHHmmsszz") & "-FutureScheduledTests"
 
-            obs.code = New POCD_MT000040.CD()
+            obs.code = New CD()
 
             If bNoKnownFutureTest Then
                 obs.code.nullFlavor = "NI"
@@ -424,16 +424,16 @@ Partial Public Class CCDA
                 obs.code.displayName = strArray(t, 5)
             End If
 
-            obs.code.originalText = New POCD_MT000040.ED
-            obs.code.originalText.reference = New POCD_MT000040.TEL
+            obs.code.originalText = New ED
+            obs.code.originalText.reference = New TEL
             ' Both originalText and text point at the description cell of this same row.
             obs.code.originalText.reference.value = "#scheduledTestDescription_" & t.ToString
 
-            obs.text = New POCD_MT000040.ED
-            obs.text.reference = New POCD_MT000040.TEL
+            obs.text = New ED
+            obs.text.reference = New TEL
             obs.text.reference.value = "#scheduledTestDescription_" & t.ToString
 
-            obs.effectiveTime = New POCD_MT000040.IVL_TS
+            obs.effectiveTime = New IVL_TS
             obs.effectiveTime = dateObj
 
             container.entryRelationship(0).Item = New Object
@@ -616,17 +616,17 @@ Partial Public Class CCDA
             ' Mood APT together with status "new" marks each test as scheduled and not yet done.
             obs.moodCode = POCD_MT000040.x_ActMoodDocumentObservation.APT
             ReDim obs.templateId(3)
-            obs.templateId(0) = New POCD_MT000040.II()
+            obs.templateId(0) = New II()
 
             'Change templateId
             obs.templateId(0).root = "2.16.840.1.113883.10.20.22.4.44"
 
             ReDim obs.id(0)
-            obs.id(0) = New POCD_MT000040.II
+            obs.id(0) = New II
             obs.id(0).root = "1.3.6.1.4.1.22812.3.99930.3.4.13.2"
             obs.id(0).extension = Now.ToString("yyyyMMddHHmmsszz") & "-DiagnosticTestsPending"
 
-            obs.code = New POCD_MT000040.CD()
+            obs.code = New CD()
 
             If bNoKnownDiagnosticTestsPending Then
                 obs.code.nullFlavor = "NI"
@@ -638,16 +638,16 @@ Partial Public Class CCDA
                 obs.code.codeSystemName = strArray(intVar2, 4)
             End If
 
-            obs.text = New POCD_MT000040.ED
-            obs.text.reference = New POCD_MT000040.TEL
+            obs.text = New ED
+            obs.text.reference = New TEL
             ' This must match the "pendingTestDescription_" cell ID set for the same row index in
             ' the table loop.
             obs.text.reference.value = "#pendingTestDescription_" & intVar2.ToString
 
-            obs.statusCode = New POCD_MT000040.CS
+            obs.statusCode = New CS
             obs.statusCode.code = "new"
 
-            obs.effectiveTime = New POCD_MT000040.IVL_TS
+            obs.effectiveTime = New IVL_TS
             obs.effectiveTime = dateObj
 
             structureBody.component(10).section.entry(iEntCount) = New POCD_MT000040.POCD_MT000040Entry

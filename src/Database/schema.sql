@@ -308,14 +308,15 @@ CREATE TABLE patient_transition_of_care (
 
 -- The framework's audit trail (AuditInsert).
 CREATE TABLE audit_log (
+    audit_id int NOT NULL PRIMARY KEY,
     screen_id int,
     patient_id int,
-    id1 int,
-    id2 int,
+    key1 int,
+    key2 int,
     description varchar(255),
-    description2 varchar(255),
-    table_name varchar(50),
-    action varchar(50),
-    code varchar(10),
+    detail varchar(255),
+    table_name varchar(64),
+    action varchar(64),
+    action_code varchar(8),
     audit_dt datetime
 );

@@ -218,6 +218,8 @@ Partial Public Class Options
         Dim s As New Process()
         Dim a As New ProcessStartInfo(path & filename)
         a.UseShellExecute = True
+        ' Mono cannot shell-open a document, so on Unix xdg-open opens it.
+        If Environment.OSVersion.Platform = PlatformID.Unix Then a = New ProcessStartInfo("xdg-open", ControlChars.Quote & (path & filename).Replace("\", "/") & ControlChars.Quote)
         a.WindowStyle = ProcessWindowStyle.Normal
         s.StartInfo = a
         s.Start()

@@ -52,6 +52,11 @@ Partial Public Class Options
         ' PatientId must be set before LoadCases, which loads that patient's cases.
         PatientId = pnPatientId
         LoadCases()
+        ' bLoadComplete is set only after the cases load. Checking the radio button afterwards
+        ' means its change event sees the form as ready; the NPI check follows it, since the
+        ' change event enables every button.
+        bLoadComplete = True
+        rbClinicalSummary.Checked = True
         ' When any provider lacks an NPI number, create, decline and the Hv action are disabled.
         ' The form still opens and still shows the loaded cases.
         If Not ProvidersHaveNpiNumbers() Then
@@ -59,10 +64,6 @@ Partial Public Class Options
             pbCreate.Enabled = False
             btnHv.Enabled = False
         End If
-        ' bLoadComplete is set only after the cases load and the NPI check. Checking the radio
-        ' button afterwards means its change event sees the form as ready.
-        bLoadComplete = True
-        rbClinicalSummary.Checked = True
     End Sub
 
     ''' <summary>

@@ -30,7 +30,9 @@ Public Module Practice
         SqlServer.Start(port, Path.Combine(work, "practice.db"), Path.Combine(here, "schema.sql"), Path.Combine(here, "data.sql"))
         gDBConnection1 = New SqlConnection("Data Source=127.0.0.1," & port & ";User ID=sa;Password=practice")
         gDBConnection1.Open()
-        gApplicationExeDirectory = here
+        gApplicationExeDirectory = here.TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
+        ' xdg-open hands a saved document to $BROWSER; here the viewer does nothing.
+        Environment.SetEnvironmentVariable("BROWSER", "true")
         Execute("UPDATE mu_setup SET ccr_path = @Path", New SqlParameter("@Path", Folder))
         started = True
     End Sub

@@ -74,10 +74,13 @@ Public Class OptionsTests
         Assert.True(File.Exists(Path.Combine(Folder, "CDA.xsl")))
         Dim xml = File.ReadAllText(saved)
         Assert.Contains("<?xml-stylesheet type=""text/xsl"" href=""CDA.xsl""?>", xml)
-        For Each expected In {"Alice", "Walker", "Zestril", "Penicillin", "Hemoglobin A1c", "Motrin", "279039007", "Pain when bending"}
+        For Each expected In {"Alice", "Walker", "Zestril", "Penicillin", "Hemoglobin A1c", "Motrin", "279039007", "Pain when bending", "Follow-up visit", "Lumbar spine X-ray"}
             Assert.Contains(expected, xml)
         Next
-        Assert.DoesNotContain("Toradol", xml)
+        ' Outside the visit's dates: given before it, an appointment before it, a finished order.
+        For Each outside In {"Toradol", "Earlier follow-up", "Complete blood count"}
+            Assert.DoesNotContain(outside, xml)
+        Next
         Assert.Equal(audits + 1, CInt(Scalar("SELECT count(*) FROM audit_log WHERE action = 'Create File'")))
         f.Close()
         Dim rc = Application.OpenForms.OfType(Of Melralin.Solutions.chirowrite.patientactivities.RecordCommunication)().Single()

@@ -199,11 +199,14 @@ Partial Public Class Options
         End If
 
         sending = True
+        ' pbCreate_Click resets AllInfoProvided, so the answer above is kept across the click.
+        Dim bAllInfoProvided As Boolean = AllInfoProvided
 
         If pbCreate.Enabled = False Then pbCreate.Enabled = True
         pbCreate.PerformClick()
 
         sending = False
+        AllInfoProvided = bAllInfoProvided
 
         If cmbFromDt.Text <> "" Or cmbToDt.Text <> "" Then
             Dim hv As HealthVaultConnect = New HealthVaultConnect(FullFileName, True, cmbToDt.Text, AllInfoProvided, sSendType)

@@ -1,0 +1,98 @@
+Imports System.Xml
+Imports Melralin.Solutions.chirowrite.patientactivities
+Imports Melralin.Solutions.Globals
+Imports CCDABuilder
+
+' Jobs 9 to 11: the document handed to HealthVault and Direct, and the Data Portability export.
+Public Class HandOverTests
+    Implements IDisposable
+
+    Private Const SectionsMissing As String = "The necessary sections needed for the CCDA document are not all selected. Would you like to continue anyway?"
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        CloseAll()
+    End Sub
+
+    ' The documents with their write times, so a test sees the files it wrote even when another
+    ' test saved one of the same name in the same second.
+    Private Shared Function Snapshot() As Dictionary(Of String, Date)
+        Return Documents().ToDictionary(Function(d) d, Function(d) File.GetLastWriteTimeUtc(d))
+    End Function
+
+    Private Shared Function Written(before As Dictionary(Of String, Date)) As String()
+        Return Documents().Where(Function(d) Not before.ContainsKey(d) OrElse before(d) <> File.GetLastWriteTimeUtc(d)).ToArray()
+    End Function
+
+    ' Each section's title with the number of filled rows in its narrative tables (none when its box
+    ' was not ticked).
+    Private Shared Function Sections(document As String) As Dictionary(Of String, Integer)
+        Dim d As New XmlDocument
+        d.Load(document)
+        Dim m As New XmlNamespaceManager(d.NameTable)
+        m.AddNamespace("h", "urn:hl7-org:v3")
+        Return d.SelectNodes("//h:section", m).Cast(Of XmlNode).ToDictionary(
+            Function(s) s.SelectSingleNode("h:title", m).InnerText, Function(s) s.SelectNodes("h:text//h:tbody/h:tr[normalize-space(.) != '']", m).Count)
+    End Function
+
+    <Fact>
+    Public Sub HealthVaultGetsTheCreatedTimelyAccessDocument()
+        Dim texts As List(Of String) = Nothing
+        Dim f = OpenOptions(1, texts)
+        Control(Of RadioButton)(f, "rbTimelyAccess").Checked = True
+        Control(Of CheckBox)(f, "cbAllergies").Checked = False
+        Dim before = Snapshot()
+        Assert.Equal({SectionsMissing}, Answering(Sub() Click(f, "btnHv"), "Yes"))
+        Dim hv = Application.OpenForms.OfType(Of HealthVaultConnect)().Single()
+        Assert.Equal({hv.FileName.Replace("\", "/")}, Written(before))
+        Assert.Equal(0, Sections(hv.FileName)("ALLERGIES, ADVERSE REACTIONS, ALERTS"))
+        Assert.Equal(New Date(2024, 12, 16).ToShortDateString(), hv.VisitDate)
+        Assert.False(hv.AllInfoProvided)
+        Assert.Equal("Time", hv.SendType)
+    End Sub
+
+    <Fact>
+    Public Sub DirectGetsTheCreatedSummaryOfCareWithItsSendType()
+        Dim texts As List(Of String) = Nothing
+        Dim f = OpenOptions(1, texts)
+        Control(Of RadioButton)(f, "rbSummaryOfCare").Checked = True
+        Control(Of CheckBox)(f, "cbAllergies").Checked = False
+        Dim before = Snapshot()
+        Assert.Equal({SectionsMissing}, Answering(Sub() Click(f, "btnDirectSend"), "Yes"))
+        Dim direct = Application.OpenForms.OfType(Of SendDirectEmail)().Single()
+        Assert.Equal(Folder & direct.FileName, direct.FullFileName)
+        Assert.Equal({direct.FullFileName.Replace("\", "/")}, Written(before))
+        Assert.Equal(2, direct.SendType)
+        Assert.Equal(1, direct.ProviderId)
+    End Sub
+
+    <Fact>
+    Public Sub DataPortabilityWritesAFullDocumentForEachPatientWithVisitsInTheRange()
+        Open()
+        Dim p As New DataPortability()
+        p.Show()
+        Control(Of DateTimePicker)(p, "dtpFromDate").Value = New Date(2024, 12, 1)
+        Control(Of DateTimePicker)(p, "dtpToDate").Value = New Date(2024, 12, 31)
+        Dim confirm As String = "CCDA Creation might take several minutes. Are you sure you would like to continue?"
+        Dim before = Snapshot()
+        Assert.Equal({confirm}, Answering(Sub() Click(p, "pbCreate"), "Yes"))
+        Dim docs = Written(before)
+        Assert.Equal({"AliceWalker"}, docs.Select(Function(d) Path.GetFileName(d).Split("_"c)(0)))
+        Assert.Equal({"PROBLEMS", "ALLERGIES, ADVERSE REACTIONS, ALERTS", "MEDICATIONS", "LAB RESULTS", "SOCIAL HISTORY",
+                      "VITAL SIGNS", "PROCEDURES", "IMMUNIZATIONS", "FUNCTIONAL AND COGNITIVE STATUS", "ENCOUNTERS DIAGNOSIS",
+                      "PLAN OF CARE", "INSTRUCTIONS", "REASON FOR VISIT", "MEDICATIONS ADMINISTERED"}, Sections(docs(0)).Keys)
+        Assert.DoesNotContain(0, Sections(docs(0)).Values)
+        Assert.Empty(Application.OpenForms.OfType(Of StatusMessage)())
+
+        ' A provider without an NPI stops the export.
+        Execute("INSERT INTO providers (provider_id, first_name, last_name) VALUES (99, 'Nora', 'Nonpi')")
+        Try
+            before = Snapshot()
+            Assert.Equal({confirm, "Please configure all providers with a NPI number before proceeding to create CCDAs."},
+                         Answering(Sub() Click(p, "pbCreate"), "Yes", "OK"))
+            Assert.Empty(Written(before))
+        Finally
+            Execute("DELETE FROM providers WHERE provider_id = 99")
+        End Try
+    End Sub
+
+End Class

@@ -13,16 +13,6 @@ Public Class HandOverTests
         CloseAll()
     End Sub
 
-    ' The documents with their write times, so a test sees the files it wrote even when another
-    ' test saved one of the same name in the same second.
-    Private Shared Function Snapshot() As Dictionary(Of String, Date)
-        Return Documents().ToDictionary(Function(d) d, Function(d) File.GetLastWriteTimeUtc(d))
-    End Function
-
-    Private Shared Function Written(before As Dictionary(Of String, Date)) As String()
-        Return Documents().Where(Function(d) Not before.ContainsKey(d) OrElse before(d) <> File.GetLastWriteTimeUtc(d)).ToArray()
-    End Function
-
     ' Each section's title with the number of filled rows in its narrative tables (none when its box
     ' was not ticked).
     Private Shared Function Sections(document As String) As Dictionary(Of String, Integer)

@@ -65,11 +65,11 @@ Public Class OptionsTests
     <Fact>
     Public Sub CreatingAClinicalSummarySavesTheVisitsDocumentAndAnAuditRow()
         Dim f = OpenOptions(1, Nothing)
-        Dim before = Documents()
+        Dim before = Snapshot()
         Dim audits = CInt(Scalar("SELECT count(*) FROM audit_log WHERE action = 'Create File'"))
         Dim texts = Answering(Sub() Click(f, "pbCreate"), "Yes")
         Assert.Equal({"Are you sure you would like to create a CCDA Document?"}, texts)
-        Dim saved = Documents().Except(before).Single()
+        Dim saved = Written(before).Single()
         Assert.Matches("AliceWalker_\d{4}_\d{2}_\d{2}_\d{2}_\d{2}_\d{2}_(AM|PM)\.xml$", saved)
         Assert.True(File.Exists(Path.Combine(Folder, "CDA.xsl")))
         Dim xml = File.ReadAllText(saved)
@@ -91,20 +91,20 @@ Public Class OptionsTests
     <Fact>
     Public Sub CreatingASummaryOfCareWithMissingSectionsRecordsTheTransition()
         Dim f = OpenOptions(1, Nothing)
-        Dim before = Documents()
+        Dim before = Snapshot()
         Dim transitions = CInt(Scalar("SELECT count(*) FROM patient_transition_of_care WHERE all_info_present = 'N'"))
         Control(Of RadioButton)(f, "rbSummaryOfCare").Checked = True
         Control(Of CheckBox)(f, "cbAllergies").Checked = False
         Dim texts = Answering(Sub() Click(f, "pbCreate"), "Yes", "Yes")
         Assert.Equal(2, texts.Count)
-        Assert.Single(Documents().Except(before))
+        Assert.Single(Written(before))
         Assert.Equal(transitions + 1, CInt(Scalar("SELECT count(*) FROM patient_transition_of_care WHERE all_info_present = 'N'")))
     End Sub
 
     <Fact>
     Public Sub TheChecksStopCreate()
         Dim f = OpenOptions(1, Nothing)
-        Dim before = Documents()
+        Dim before = Snapshot()
         ' No dates: the case without visits.
         Control(Of ComboBox)(f, "cmbCases").SelectedIndex = 1
         Assert.Equal({"Please select the From and To dates before proceeding to create the CCDA Document."}, Answering(Sub() Click(f, "pbCreate")))
@@ -117,7 +117,7 @@ Public Class OptionsTests
         Control(Of CheckBox)(f, "cbPatientName").Checked = False
         Dim texts = Answering(Sub() Click(f, "pbCreate"), "Yes", "No")
         Assert.StartsWith("The necessary sections needed for the Clinical Summary", texts(1))
-        Assert.Empty(Documents().Except(before))
+        Assert.Empty(Written(before))
     End Sub
 
     <Fact>

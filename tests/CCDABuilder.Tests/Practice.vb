@@ -55,6 +55,16 @@ Public Module Practice
         Return Directory.GetFiles(Folder, "*.xml")
     End Function
 
+    ' The documents with their write times, so a test sees the files it wrote even when another
+    ' test saved one of the same name in the same second.
+    Public Function Snapshot() As Dictionary(Of String, Date)
+        Return Documents().ToDictionary(Function(d) d, Function(d) File.GetLastWriteTimeUtc(d))
+    End Function
+
+    Public Function Written(before As Dictionary(Of String, Date)) As String()
+        Return Documents().Where(Function(d) Not before.ContainsKey(d) OrElse before(d) <> File.GetLastWriteTimeUtc(d)).ToArray()
+    End Function
+
     ''' <summary>
     ''' Runs action while a timer answers each message box that opens, in turn, with the given
     ''' buttons ("Yes", "No" or "OK"); returns the texts of the boxes it answered.

@@ -1,8 +1,8 @@
 ' Stands in for the practice program's patient screens that Options hands documents to
 ' (Melralin.Solutions.chirowrite.patientactivities): HealthVaultConnect, SendDirectEmail and
 ' RecordCommunication. HealthVault (a cloud account service) and Direct (a secure-mail network) are
-' outside services and are not rebuilt: each window only shows what it was handed, keeps it as
-' read-only properties, and closes with its button.
+' outside services and are not rebuilt: each window only shows what it was handed, keeps the values
+' a caller may read as read-only properties, and closes with its button.
 
 Namespace Melralin.Solutions.chirowrite.patientactivities
 
@@ -46,131 +46,55 @@ Namespace Melralin.Solutions.chirowrite.patientactivities
     Public Class HealthVaultConnect
         Inherits HandOverWindow
 
-        Private ReadOnly _FileName As String
-        Private ReadOnly _Flag As Boolean
-        Private ReadOnly _VisitDate As String
-        Private ReadOnly _AllInfoProvided As Boolean
-        Private ReadOnly _SendType As String
+        Public ReadOnly Property FileName As String
+        Public ReadOnly Property VisitDate As String
+        Public ReadOnly Property AllInfoProvided As Boolean
+        ''' <summary>"Summ" clinical summary, "Time" timely access.</summary>
+        Public ReadOnly Property SendType As String
 
-        ''' <param name="SendType">"Summ" clinical summary, "Time" timely access.</param>
         Public Sub New(ByVal FileName As String, ByVal Flag As Boolean, ByVal VisitDate As String, ByVal AllInfoProvided As Boolean, ByVal SendType As String)
             MyBase.New("HealthVault", "File: " & FileName, "Flag: " & Flag.ToString, "Visit date: " & VisitDate, _
                        "All info provided: " & AllInfoProvided.ToString, "Send type: " & SendType)
-            _FileName = FileName
-            _Flag = Flag
-            _VisitDate = VisitDate
-            _AllInfoProvided = AllInfoProvided
-            _SendType = SendType
+            Me.FileName = FileName
+            Me.VisitDate = VisitDate
+            Me.AllInfoProvided = AllInfoProvided
+            Me.SendType = SendType
         End Sub
-
-        Public ReadOnly Property FileName As String
-            Get
-                Return _FileName
-            End Get
-        End Property
-        ''' <summary>The Boolean the caller hands (Options passes True).</summary>
-        Public ReadOnly Property Flag As Boolean
-            Get
-                Return _Flag
-            End Get
-        End Property
-        Public ReadOnly Property VisitDate As String
-            Get
-                Return _VisitDate
-            End Get
-        End Property
-        Public ReadOnly Property AllInfoProvided As Boolean
-            Get
-                Return _AllInfoProvided
-            End Get
-        End Property
-        Public ReadOnly Property SendType As String
-            Get
-                Return _SendType
-            End Get
-        End Property
     End Class
 
     ''' <summary>The Direct mail hand-over: the document, what kind of send it is and the provider.</summary>
     Public Class SendDirectEmail
         Inherits HandOverWindow
 
-        Private ReadOnly _FullFileName As String
-        Private ReadOnly _FileName As String
-        Private ReadOnly _Flag As Boolean
-        Private ReadOnly _SendType As Integer
-        Private ReadOnly _ProviderId As Integer
+        Public ReadOnly Property FullFileName As String
+        Public ReadOnly Property FileName As String
+        ''' <summary>0 clinical summary, 1 summary of care with all info, 2 without.</summary>
+        Public ReadOnly Property SendType As Integer
+        Public ReadOnly Property ProviderId As Integer
 
-        ''' <param name="SendType">0 clinical summary, 1 summary of care with all info, 2 without.</param>
         Public Sub New(ByVal FullFileName As String, ByVal FileName As String, ByVal Flag As Boolean, ByVal SendType As Integer, ByVal ProviderId As Integer)
             MyBase.New("Send Direct Email", "Full file name: " & FullFileName, "File name: " & FileName, "Flag: " & Flag.ToString, _
                        "Send type: " & SendType.ToString, "Provider id: " & ProviderId.ToString)
-            _FullFileName = FullFileName
-            _FileName = FileName
-            _Flag = Flag
-            _SendType = SendType
-            _ProviderId = ProviderId
+            Me.FullFileName = FullFileName
+            Me.FileName = FileName
+            Me.SendType = SendType
+            Me.ProviderId = ProviderId
         End Sub
-
-        Public ReadOnly Property FullFileName As String
-            Get
-                Return _FullFileName
-            End Get
-        End Property
-        Public ReadOnly Property FileName As String
-            Get
-                Return _FileName
-            End Get
-        End Property
-        ''' <summary>The Boolean the caller hands (Options passes True).</summary>
-        Public ReadOnly Property Flag As Boolean
-            Get
-                Return _Flag
-            End Get
-        End Property
-        Public ReadOnly Property SendType As Integer
-            Get
-                Return _SendType
-            End Get
-        End Property
-        Public ReadOnly Property ProviderId As Integer
-            Get
-                Return _ProviderId
-            End Get
-        End Property
     End Class
 
     ''' <summary>The host's screen that records a communication with the patient.</summary>
     Public Class RecordCommunication
         Inherits HandOverWindow
 
-        Private ReadOnly _CommunicationType As Integer
-        Private ReadOnly _VisitDate As String
-        Private ReadOnly _AllInfoProvided As Boolean
+        Public ReadOnly Property VisitDate As String
+        Public ReadOnly Property AllInfoProvided As Boolean
 
         Public Sub New(ByVal CommunicationType As Integer, ByVal VisitDate As String, ByVal AllInfoProvided As Boolean)
             MyBase.New("Record Communication", "Type: " & CommunicationType.ToString, "Visit date: " & VisitDate, _
                        "All info provided: " & AllInfoProvided.ToString)
-            _CommunicationType = CommunicationType
-            _VisitDate = VisitDate
-            _AllInfoProvided = AllInfoProvided
+            Me.VisitDate = VisitDate
+            Me.AllInfoProvided = AllInfoProvided
         End Sub
-
-        Public ReadOnly Property CommunicationType As Integer
-            Get
-                Return _CommunicationType
-            End Get
-        End Property
-        Public ReadOnly Property VisitDate As String
-            Get
-                Return _VisitDate
-            End Get
-        End Property
-        Public ReadOnly Property AllInfoProvided As Boolean
-            Get
-                Return _AllInfoProvided
-            End Get
-        End Property
     End Class
 
 End Namespace

@@ -51,7 +51,7 @@ Public Module Practice
         End Using
     End Sub
 
-    Public Function Documents() As String()
+    Private Function Documents() As String()
         Return Directory.GetFiles(Folder, "*.xml")
     End Function
 

@@ -157,11 +157,11 @@ Partial Public Class Options
                 LoadCases()
                 ' VisitId is read from aVisitIds at the index of the current cmbToDt selection, so
                 ' LoadCases must leave that list parallel to the to-date items. With no visits
-                ' loaded, no document is created for this patient.
+                ' loaded, VisitId is not assigned for this patient.
                 If aVisitIds.Count > 0 Then
                     VisitId = CInt(aVisitIds(cmbToDt.SelectedIndex))
-                    CreateCDAFile()
                 End If
+                CreateCDAFile()
             Next
         End If
     End Sub

@@ -24,6 +24,15 @@ Public Class HandOverTests
             Function(s) s.SelectSingleNode("h:title", m).InnerText, Function(s) s.SelectNodes("h:text//h:tbody/h:tr[normalize-space(.) != '']", m).Count)
     End Function
 
+    ' The narrative text of the section with the given title.
+    Private Shared Function SectionText(document As String, title As String) As String
+        Dim d As New XmlDocument
+        d.Load(document)
+        Dim m As New XmlNamespaceManager(d.NameTable)
+        m.AddNamespace("h", "urn:hl7-org:v3")
+        Return d.SelectSingleNode("//h:section[h:title = '" & title & "']/h:text", m).InnerText
+    End Function
+
     <Fact>
     Public Sub HealthVaultGetsTheCreatedTimelyAccessDocument()
         Dim texts As List(Of String) = Nothing
@@ -56,7 +65,7 @@ Public Class HandOverTests
     End Sub
 
     <Fact>
-    Public Sub DataPortabilityWritesAFullDocumentForEachPatientWithVisitsInTheRange()
+    Public Sub DataPortabilityWritesAFullDocumentForEveryPatient()
         Open()
         Dim p As New DataPortability()
         p.Show()
@@ -65,12 +74,19 @@ Public Class HandOverTests
         Dim confirm As String = "CCDA Creation might take several minutes. Are you sure you would like to continue?"
         Dim before = Snapshot()
         Assert.Equal({confirm}, Answering(Sub() Click(p, "pbCreate"), "Yes"))
-        Dim docs = Written(before)
-        Assert.Equal({"AliceWalker"}, docs.Select(Function(d) Path.GetFileName(d).Split("_"c)(0)))
+        Dim docs = Written(before).OrderBy(Function(d) d).ToArray()
+        Assert.Equal({"AliceWalker", "CarolDavis", "RobertBrown"}, docs.Select(Function(d) Path.GetFileName(d).Split("_"c)(0)))
         Assert.Equal({"PROBLEMS", "ALLERGIES, ADVERSE REACTIONS, ALERTS", "MEDICATIONS", "LAB RESULTS", "SOCIAL HISTORY",
                       "VITAL SIGNS", "PROCEDURES", "IMMUNIZATIONS", "FUNCTIONAL AND COGNITIVE STATUS", "ENCOUNTERS DIAGNOSIS",
                       "PLAN OF CARE", "INSTRUCTIONS", "REASON FOR VISIT", "MEDICATIONS ADMINISTERED"}, Sections(docs(0)).Keys)
         Assert.DoesNotContain(0, Sections(docs(0)).Values)
+        ' Alice's visit sections come from her last visit in the range.
+        Assert.Contains("12/16/2024", SectionText(docs(0), "ENCOUNTERS DIAGNOSIS"))
+        Assert.DoesNotContain("No Known", SectionText(docs(0), "REASON FOR VISIT"))
+        ' Robert has no visit in the range: his own data, and "No Known" rows in the visit sections.
+        Assert.Contains("Norvasc", SectionText(docs(2), "MEDICATIONS"))
+        Assert.Contains("No Known Encounter Diagnoses", SectionText(docs(2), "ENCOUNTERS DIAGNOSIS"))
+        Assert.Contains("No Known Visit Reasons", SectionText(docs(2), "REASON FOR VISIT"))
         Assert.Empty(Application.OpenForms.OfType(Of StatusMessage)())
 
         ' A provider without an NPI stops the export.

@@ -453,9 +453,9 @@ Partial Public Class CCDA
                 aAct2.id(0).nullFlavor = "UNK"
                 aAct2.code = New CD()
                 aAct2.code.code = "NA"
-                aAct.text = New ED
-                aAct.text.reference = New TEL
-                aAct.text.reference.value = "#recommendedAids_" & iRow.ToString
+                aAct2.text = New ED
+                aAct2.text.reference = New TEL
+                aAct2.text.reference.value = "#recommendedAids_" & iRow.ToString
                 aAct2.reference = New POCD_MT000040Reference(0) {}
                 aAct2.reference(0) = New POCD_MT000040Reference
                 aAct2.reference(0).typeCode = x_ActRelationshipExternalReference.REFR

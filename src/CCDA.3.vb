@@ -178,9 +178,9 @@ Partial Public Class CCDA
                     ' culture and throws on text it cannot read, so each date must be parseable,
                     ' UNK, blank or a dash.
                     If data(ctr, 2).Trim <> "" And data(ctr, 2).Trim <> "-" Then
-                        ' The format gives 14 digits of local date and time followed by a signed
-                        ' two-digit hour offset, such as +05.
-                        efTLow.value = CDate(data(ctr, 2)).ToString("yyyyMMddHHmmsszz")
+                        ' The format gives 14 digits of local date and time followed by the signed
+                        ' four-digit offset, such as +0500.
+                        efTLow.value = CDate(data(ctr, 2)).ToString("yyyyMMddHHmmsszzz").Replace(":", "")
                     End If
                 End If
             Else
@@ -196,7 +196,7 @@ Partial Public Class CCDA
                     efTHigh.nullFlavor = "UNK"
                 Else
                     If data(ctr, 3).Trim <> "" And data(ctr, 3).Trim <> "-" Then
-                        efTHigh.value = CDate(data(ctr, 3)).ToString("yyyyMMddHHmmsszz")
+                        efTHigh.value = CDate(data(ctr, 3)).ToString("yyyyMMddHHmmsszzz").Replace(":", "")
                     Else
                         ' An open-ended problem gets its high bound flagged NA rather than left
                         ' empty.
@@ -235,7 +235,7 @@ Partial Public Class CCDA
             problemObs.classCode = "OBS"
             problemObs.moodCode = New x_ActMoodDocumentObservation()
             problemObs.moodCode = x_ActMoodDocumentObservation.EVN
-            If data(ctr, 0) <> "" And data(ctr, 0) <> "0" Then
+            If data(ctr, 0) = "" Or data(ctr, 0) = "0" Then
                 problemObs.nullFlavor = "NI"
             End If
             problemObs.templateId = New II(2) {}
@@ -250,7 +250,7 @@ Partial Public Class CCDA
             problemObs.templateId(2).assigningAuthorityName = "IHE PCC"
             problemObs.id = New II(0) {}
             problemObs.id(0) = New II()
-            problemObs.id(0).root = "de93931f-0eef-4829-8b55-5380c7d1b04d"
+            problemObs.id(0).root = Guid.NewGuid.ToString
             problemObs.code = New CD
             If data(ctr, 0) <> "" Then
                 problemObs.code.code = "282291009"
@@ -318,7 +318,7 @@ Partial Public Class CCDA
                 problemObs.entryRelationship = New POCD_MT000040EntryRelationship(0) {}
                 problemObs.entryRelationship(0) = New POCD_MT000040EntryRelationship
                 problemObs.entryRelationship(0).typeCode = New x_ActRelationshipEntryRelationship()
-                problemObs.entryRelationship(0).typeCode = x_ActRelationshipEntryRelationship.RSON
+                problemObs.entryRelationship(0).typeCode = x_ActRelationshipEntryRelationship.REFR
 
                 Dim statusCodeObs As New POCD_MT000040Observation
                 statusCodeObs.classCode = "OBS"

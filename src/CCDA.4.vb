@@ -171,13 +171,13 @@ Partial Public Class CCDA
             Else
                 ' "UNK" becomes a nullFlavor. A blank or "-" start date leaves low with neither a
                 ' value nor a nullFlavor. Anything else goes through CDate with the current
-                ' culture and throws if it cannot be parsed. The "zz" suffix is the signed hour
-                ' offset, so a local time at UTC-5 ends in "-05".
+                ' culture and throws if it cannot be parsed. The "zzz" suffix, less its colon, is
+                ' the signed offset, so a local time at UTC-5 ends in "-0500".
                 If aMedData(i, 10) = "UNK" Then
                     effTimeLow.nullFlavor = "UNK"
                 Else
                     If aMedData(i, 10).Trim <> "" And aMedData(i, 10).Trim <> "-" Then
-                        effTimeLow.value = CDate(aMedData(i, 10)).ToString("yyyyMMddHHmmsszz")
+                        effTimeLow.value = CDate(aMedData(i, 10)).ToString("yyyyMMddHHmmsszzz").Replace(":", "")
                     End If
                 End If
             End If
@@ -360,7 +360,7 @@ Partial Public Class CCDA
                 templateSup1.moodCode = Nothing
                 templateSup1.moodCode = CDAR2.x_DocumentSubstanceMood.EVN
                 templateSup1.templateId = New II() {New II}
-                templateSup1.templateId(0).root = "2.16.840.1.113883.3.88.1.11.32.11"
+                templateSup1.templateId(0).root = "2.16.840.1.113883.3.88.11.32.11"
                 templateSup1.id = New II() {New II}
                 templateSup1.id(0).root = "d2349f15-8828-4639-b799-9b7dda285421"
 

@@ -154,7 +154,7 @@ Partial Public Class CCDA
             Dim tSubstanceAdministration As New POCD_MT000040SubstanceAdministration()
             tSubstanceAdministration.classCode = "SBADM"
             tSubstanceAdministration.moodCode = Nothing
-            tSubstanceAdministration.moodCode = x_DocumentSubstanceMood.INT
+            tSubstanceAdministration.moodCode = x_DocumentSubstanceMood.EVN
             If bNoKnownMedsAdministered = True Then
                 tSubstanceAdministration.nullFlavor = "NI"
             End If
@@ -166,9 +166,9 @@ Partial Public Class CCDA
             tSubstanceAdministration.id(0) = New II()
             tSubstanceAdministration.id(0).root = "1.3.6.1.4.1.22812.3.99930.3.4.9"
             ' The extension is the current local time to the second plus the offset hours,
-            ' followed by "-MedicationsAdministered". Entries built within the same second get the
-            ' same extension.
-            tSubstanceAdministration.id(0).extension = Now.ToString("yyyyMMddHHmmsszz") & "-MedicationsAdministered"
+            ' followed by "-MedicationsAdministered" and the row index, which separates entries
+            ' built within the same second.
+            tSubstanceAdministration.id(0).extension = Now.ToString("yyyyMMddHHmmsszz") & "-MedicationsAdministered" & iEntryCount.ToString()
 
             ' DRAW
             tSubstanceAdministration.statusCode = New CS()
@@ -483,7 +483,7 @@ Partial Public Class CCDA
             ElseIf sContent(iEntryCount, 9) = "UNK" Then
                 lowEffectiveTime.nullFlavor = "UNK"
             ElseIf sContent(iEntryCount, 9).Trim() <> "" And sContent(iEntryCount, 9).Trim() <> "-" Then
-                lowEffectiveTime.value = CDate(sContent(iEntryCount, 9)).ToString("yyyyMMddHHmmsszz")
+                lowEffectiveTime.value = CDate(sContent(iEntryCount, 9)).ToString("yyyyMMddHHmmsszzz").Replace(":", "")
             End If
             lowEffectiveTime.inclusive = True
             oEffectiveTime.Items(0) = lowEffectiveTime

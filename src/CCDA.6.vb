@@ -581,7 +581,7 @@ Partial Public Class CCDA
         entryOrg.statusCode.code = "completed"
         entryOrg.effectiveTime = New IVL_TS()
         ' The organizer time is when the document is built, not any of the observation dates.
-        entryOrg.effectiveTime.value = Now.ToString("yyyyMMddHHmmsszz")
+        entryOrg.effectiveTime.value = Now.ToString("yyyyMMddHHmmsszzz").Replace(":", "")
 
         entryOrg.component = New POCD_MT000040Component4(variable.GetLength(0) - 1) {}
         For i As Integer = 0 To variable.GetLength(0) - 1 Step 1
@@ -613,7 +613,7 @@ Partial Public Class CCDA
             obs.id = New II(0) {}
             obs.id(0) = New II()
             obs.id(0).root = "2.16.840.1.113883.3.3208.101.10"
-            obs.id(0).extension = Now.ToString("yyyyMMddHHmmsszz") & "-VitalSignsObservation"
+            obs.id(0).extension = Now.ToString("yyyyMMddHHmmsszz") & "-VitalSignsObservation" & i.ToString()
             obs.code = New CD()
             If bNullFlavor Then
                 obs.code.nullFlavor = "NI"

@@ -154,14 +154,13 @@ Partial Public Class CCDA
                 lowProc.nullFlavor = "NI"
             Else
 
-                ' Only "UNK" and blank are treated as missing here. Any other text that is not
-                ' a date, "-" included, reaches CDate and throws. Blank leaves low with
-                ' neither a value nor a nullFlavor.
+                ' "UNK" gives nullFlavor UNK. Blank and "-" leave low with neither a value nor
+                ' a nullFlavor. Any other text that is not a date reaches CDate and throws.
                 If Status(i, 1) = "UNK" Then
                     lowProc.nullFlavor = "UNK"
                 Else
 
-                    If Status(i, 1).Trim <> "" Then
+                    If Status(i, 1).Trim <> "" And Status(i, 1).Trim <> "-" Then
                         ' CDate parses using the current culture. Only the day is kept, for
                         ' example a procedure at 14:30 is written as yyyyMMdd with the time
                         ' dropped.
@@ -486,6 +485,8 @@ Partial Public Class CCDA
                     substanceAdmin.entryRelationship(0) = New POCD_MT000040EntryRelationship
 
                     substanceAdmin.entryRelationship(0).typeCode = x_ActRelationshipEntryRelationship.RSON
+                    ' A refusal reason means the vaccine was not given.
+                    substanceAdmin.negationInd = True
 
                     Dim pObs As New POCD_MT000040Observation
                     pObs.classCode = "OBS"
@@ -653,9 +654,9 @@ Partial Public Class CCDA
                 Else
 
                     If Status(i, 2).Trim <> "" And Status(i, 2).Trim <> "-" Then
-                        ' Unlike the other two sections, this keeps the time and hour offset,
-                        ' giving 17 characters, for example 14 digits followed by "+01".
-                        low.value = CDate(Status(i, 2)).ToString("yyyyMMddHHmmsszz")
+                        ' Unlike the other two sections, this keeps the time and offset, giving
+                        ' 19 characters, for example 14 digits followed by "+0100".
+                        low.value = CDate(Status(i, 2)).ToString("yyyyMMddHHmmsszzz").Replace(":", "")
                     End If
                 End If
             End If

@@ -211,8 +211,8 @@ Partial Public Class CCDA
             entry0_Referral.id(0) = New II
             entry0_Referral.id(0).root = "1.3.6.1.4.1.22812.3.99930.3.4.13.1"
             ' The extension comes from the clock to the second plus the UTC offset hours (zz,
-            ' e.g. "+02"). Entries built within the same second therefore share it.
-            entry0_Referral.id(0).extension = Now.ToString("yyyyMMddHHmmsszz") & "-Referrals"
+            ' e.g. "+02"), and the row index that separates entries built within the same second.
+            entry0_Referral.id(0).extension = Now.ToString("yyyyMMddHHmmsszz") & "-Referrals" & row.ToString
 
             entry0_Referral.code = New CD
             entry0_Referral.code.nullFlavor = "UNK" '"NI" fail validation with null flavor information required
@@ -235,7 +235,7 @@ Partial Public Class CCDA
                 referral_AssignedEntity.classCode = Nothing
                 referral_AssignedEntity.id(0).root = "2.16.840.1.113883.3.3208.101.3"
             Else
-                referral_AssignedEntity.id(0).root = (New System.Guid).ToString
+                referral_AssignedEntity.id(0).root = System.Guid.NewGuid.ToString
             End If
             ReDim referral_AssignedEntity.addr(0)
             referral_AssignedEntity.addr(0) = New AD

@@ -162,9 +162,9 @@ Partial Public Class CCDA
                     If Not strArray(t, 1).Trim = "" And Not strArray(t, 1).Trim = "-" Then
                         ' CDate parses using the current culture and throws on text it cannot
                         ' read. "UNK" sets nullFlavor UNK, while blank or "-" leaves both value
-                        ' and nullFlavor unset. The "zz" part writes a signed two-digit UTC
-                        ' offset, so 14:05:09 at UTC-5 ends in "140509-05".
-                        dateStruc.value = CDate(strArray(t, 1)).ToString("yyyyMMddHHmmsszz")
+                        ' and nullFlavor unset. The "zzz" part, less its colon, writes the
+                        ' signed UTC offset, so 14:05:09 at UTC-5 ends in "140509-0500".
+                        dateStruc.value = CDate(strArray(t, 1)).ToString("yyyyMMddHHmmsszzz").Replace(":", "")
                     End If
                 End If
             End If
@@ -355,7 +355,7 @@ Partial Public Class CCDA
                     dateStruc.nullFlavor = "UNK"
                 Else
                     If Not strArray(t, 1).Trim = "" And Not strArray(t, 1).Trim = "-" Then
-                        dateStruc.value = CDate(strArray(t, 1)).ToString("yyyyMMddHHmmsszz")
+                        dateStruc.value = CDate(strArray(t, 1)).ToString("yyyyMMddHHmmsszzz").Replace(":", "")
                     End If
                 End If
             End If
@@ -408,12 +408,17 @@ Partial Public Class CCDA
             If bNoKnownFutureTest Then
                 obs.code.nullFlavor = "NI"
             Else
-                ' An empty code or code system name is set to Nothing so that attribute is left
-                ' out of the code.
+                ' An empty code, code system or code system name is set to Nothing so that
+                ' attribute is left out of the code.
                 If Not strArray(t, 2) = "" Then
                     obs.code.code = strArray(t, 2)
                 Else
                     obs.code.code = Nothing
+                End If
+                If Not strArray(t, 3) = "" Then
+                    obs.code.codeSystem = strArray(t, 3)
+                Else
+                    obs.code.codeSystem = Nothing
                 End If
                 If Not strArray(t, 4) = "" Then
                     obs.code.codeSystemName = strArray(t, 4)
@@ -598,7 +603,7 @@ Partial Public Class CCDA
                     dateStruc.nullFlavor = "UNK"
                 Else
                     If Not strArray(intVar2, 1).Trim = "" And Not strArray(intVar2, 1).Trim = "-" Then
-                        dateStruc.value = CDate(strArray(intVar2, 1)).ToString("yyyyMMddHHmmsszz")
+                        dateStruc.value = CDate(strArray(intVar2, 1)).ToString("yyyyMMddHHmmsszzz").Replace(":", "")
                     End If
                 End If
             End If
@@ -634,6 +639,7 @@ Partial Public Class CCDA
                 ' Unlike the future tests routine, empty strings are passed through here as they
                 ' are, not replaced with Nothing.
                 obs.code.code = strArray(intVar2, 2)
+                obs.code.codeSystem = strArray(intVar2, 3)
                 obs.code.displayName = strArray(intVar2, 5)
                 obs.code.codeSystemName = strArray(intVar2, 4)
             End If

@@ -164,28 +164,29 @@ Partial Public Class CCDA
 #End Region
 
   Private Sub CleanData()
-    ' Clear empties whatever lists the fields hold. After an earlier SetData these are the
-    ' caller's own lists, since SetData stores references rather than copies.
-    aAdditionalProviders.Clear()
-    aProblems.Clear()
-    aSocialHistory.Clear()
-    aMedications.Clear()
-    aAllergies.Clear()
-    aLabResults.Clear()
-    aVitalSigns.Clear()
-    aProcedures.Clear()
-    aImmunizations.Clear()
-    aFunctionalCognitiveStatus.Clear()
-    aEncounterDiagnosis.Clear()
-    aCarePlans.Clear()
-    aReferrals.Clear()
-    aInstructions.Clear()
-    aVisitReasons.Clear()
-    aFutureAppointments.Clear()
-    aFutureScheduledTest.Clear()
-    aDiagnosticTestPending.Clear()
-    aRecommendedAids.Clear()
-    aMedicationsAdministered.Clear()
+    ' New lists replace whatever the fields hold. After an earlier SetData these are the
+    ' caller's own lists, since SetData stores references rather than copies, so they are left
+    ' as they are.
+    aAdditionalProviders = New ArrayList
+    aProblems = New ArrayList
+    aSocialHistory = New ArrayList
+    aMedications = New ArrayList
+    aAllergies = New ArrayList
+    aLabResults = New ArrayList
+    aVitalSigns = New ArrayList
+    aProcedures = New ArrayList
+    aImmunizations = New ArrayList
+    aFunctionalCognitiveStatus = New ArrayList
+    aEncounterDiagnosis = New ArrayList
+    aCarePlans = New ArrayList
+    aReferrals = New ArrayList
+    aInstructions = New ArrayList
+    aVisitReasons = New ArrayList
+    aFutureAppointments = New ArrayList
+    aFutureScheduledTest = New ArrayList
+    aDiagnosticTestPending = New ArrayList
+    aRecommendedAids = New ArrayList
+    aMedicationsAdministered = New ArrayList
     oPatientObj = Nothing
     oProviderObj = Nothing
     oAdminPersonObj = Nothing

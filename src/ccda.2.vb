@@ -315,7 +315,7 @@ Partial Public Class CCDA
         '------------------------------------
         doc.id = New CDAR2Net.base.II
         doc.id.root = "1.3.6.1.4.1.21367.2005.3.100" 'id
-        doc.id.extension = "5f9991ad-604f-4df0-88a5-9800934a5275"
+        doc.id.extension = Guid.NewGuid.ToString
         '------------------------------------
         'code
         '------------------------------------
@@ -335,11 +335,11 @@ Partial Public Class CCDA
         'effectiveTime
         '------------------------------------
         doc.effectiveTime = New CDAR2Net.base.TS
-        ' "yyyyMMddHHmmsszz" gives 14 digits of local time followed by the signed UTC offset in
-        ' whole hours, such as "+05" or "-07"; zz leaves out the offset minutes. Now is read again
+        ' "yyyyMMddHHmmsszzz" less its colon gives 14 digits of local time followed by the signed
+        ' UTC offset in hours and minutes, such as "+0500" or "-0700". Now is read again
         ' for the author time, the legal authenticator time and the service event, so these values
         ' can differ by the time taken between those lines.
-        doc.effectiveTime.value = Now.ToString("yyyyMMddHHmmsszz")
+        doc.effectiveTime.value = Now.ToString("yyyyMMddHHmmsszzz").Replace(":", "")
         '------------------------------------
         'confidentialityCode
         '------------------------------------
@@ -450,7 +450,7 @@ Partial Public Class CCDA
         '------------------------------------
         If bEthnicity Then
             doc.recordTarget(0).patientRole.patient.ethnicGroupCode = New CDAR2Net.base.CE
-            If oPatientObj.Ethnicity.Code <> "" Or oPatientObj.Ethnicity.DisplayName <> "" Then
+            If oPatientObj.Ethnicity.Code <> "" And oPatientObj.Ethnicity.DisplayName <> "" Then
                 doc.recordTarget(0).patientRole.patient.ethnicGroupCode.code = oPatientObj.Ethnicity.Code
                 doc.recordTarget(0).patientRole.patient.ethnicGroupCode.displayName = oPatientObj.Ethnicity.DisplayName
                 doc.recordTarget(0).patientRole.patient.ethnicGroupCode.codeSystem = "2.16.840.1.113883.6.238"
@@ -531,7 +531,7 @@ Partial Public Class CCDA
         'time
         '------------------------------------
         doc.author(0).time = New CDAR2Net.base.TS
-        doc.author(0).time.value = Now.ToString("yyyyMMddHHmmsszz")
+        doc.author(0).time.value = Now.ToString("yyyyMMddHHmmsszzz").Replace(":", "")
         '------------------------------------
         'assignedAuthor
         '------------------------------------
@@ -709,7 +709,7 @@ Partial Public Class CCDA
         'time
         '------------------------------------
         doc.legalAuthenticator.time = New CDAR2Net.base.TS
-        doc.legalAuthenticator.time.value = Now.ToString("yyyyMMddHHmmsszz")
+        doc.legalAuthenticator.time.value = Now.ToString("yyyyMMddHHmmsszzz").Replace(":", "")
         '------------------------------------
         'signatureCode
         '------------------------------------
@@ -804,7 +804,7 @@ Partial Public Class CCDA
         '------------------------------------
         doc.documentationOf(0).serviceEvent.effectiveTime = New CDAR2Net.base.IVL_TS
         ' Besides low and high, this interval also carries a single value set to the current time.
-        doc.documentationOf(0).serviceEvent.effectiveTime.value = Now.ToString("yyyyMMddHHmmsszz") 'effectiveTime
+        doc.documentationOf(0).serviceEvent.effectiveTime.value = Now.ToString("yyyyMMddHHmmsszzz").Replace(":", "") 'effectiveTime
         ' Items and ItemsElementName are parallel arrays: ItemsElementName(i) gives the element
         ' name used for Items(i), so index 0 is written as low and index 1 as high. Reordering one
         ' array without the other swaps the bounds.
@@ -814,14 +814,14 @@ Partial Public Class CCDA
         ' element is still written with inclusive set but without a value. Non-blank text must be
         ' something CDate can read, or InvalidCastException is thrown.
         If StartDt.Trim <> "" Then
-            DirectCast(doc.documentationOf(0).serviceEvent.effectiveTime.Items(0), CDAR2Net.base.TS).value = CDate(StartDt).ToString("yyyyMMddHHmmsszz")
+            DirectCast(doc.documentationOf(0).serviceEvent.effectiveTime.Items(0), CDAR2Net.base.TS).value = CDate(StartDt).ToString("yyyyMMddHHmmsszzz").Replace(":", "")
         End If
         DirectCast(doc.documentationOf(0).serviceEvent.effectiveTime.Items(0), CDAR2Net.base.IVXB_TS).inclusive = True
         doc.documentationOf(0).serviceEvent.effectiveTime.Items(1) = New CDAR2Net.base.IVXB_TS
         ' EndDt follows the same rule as StartDt: it must not be Nothing, blank leaves high
         ' without a value, and unreadable text throws in CDate.
         If EndDt.Trim <> "" Then
-            DirectCast(doc.documentationOf(0).serviceEvent.effectiveTime.Items(1), CDAR2Net.base.TS).value = CDate(EndDt).ToString("yyyyMMddHHmmsszz")
+            DirectCast(doc.documentationOf(0).serviceEvent.effectiveTime.Items(1), CDAR2Net.base.TS).value = CDate(EndDt).ToString("yyyyMMddHHmmsszzz").Replace(":", "")
         End If
 
         DirectCast(doc.documentationOf(0).serviceEvent.effectiveTime.Items(1), CDAR2Net.base.IVXB_TS).inclusive = True
@@ -998,7 +998,7 @@ Partial Public Class CCDA
                     ' The id extension is provider.ProviderID, written as it is.
                     xmlSerEvAssignedEntity2.id = New CDAR2Net.base.II(0) {}
                     xmlSerEvAssignedEntity2.id(0) = New CDAR2Net.base.II
-                    xmlSerEvAssignedEntity2.id(0).root = New Guid().ToString
+                    xmlSerEvAssignedEntity2.id(0).root = Guid.NewGuid.ToString
                     xmlSerEvAssignedEntity2.id(0).extension = provider.ProviderID
 
                     xmlSerEvAssignedEntity2.addr = New CDAR2Net.base.AD(0) {}
@@ -1106,13 +1106,13 @@ Partial Public Class CCDA
         ' Nothing, a blank leaves the bound without a value, and text that CDate cannot read
         ' throws.
         If StartDt.Trim <> "" Then
-            DirectCast(xmlComponent1EncounterEffectiveTime.Items(0), CDAR2Net.base.TS).value = CDate(StartDt).ToString("yyyyMMddHHmmsszz")
+            DirectCast(xmlComponent1EncounterEffectiveTime.Items(0), CDAR2Net.base.TS).value = CDate(StartDt).ToString("yyyyMMddHHmmsszzz").Replace(":", "")
         End If
 
         DirectCast(xmlComponent1EncounterEffectiveTime.Items(0), CDAR2Net.base.IVXB_TS).inclusive = True
         xmlComponent1EncounterEffectiveTime.Items(1) = New CDAR2Net.base.IVXB_TS
         If EndDt.Trim <> "" Then
-            DirectCast(xmlComponent1EncounterEffectiveTime.Items(1), CDAR2Net.base.TS).value = CDate(EndDt).ToString("yyyyMMddHHmmsszz")
+            DirectCast(xmlComponent1EncounterEffectiveTime.Items(1), CDAR2Net.base.TS).value = CDate(EndDt).ToString("yyyyMMddHHmmsszzz").Replace(":", "")
         End If
         ' This uses the same pairing as the service event: index 0 of Items is low and index 1 is
         ' high, matched by position with this array.

@@ -40,7 +40,8 @@ Public Class CcdaTests
         Return DirectCast(boxed, CCDA.MedObjStruct)
     End Function
 
-    Private Function Build(Optional empty As Boolean = False) As CCDA
+    ' times > 1 generates again on the same CCDA with the same lists.
+    Private Function Build(Optional empty As Boolean = False, Optional times As Integer = 1) As CCDA
         Dim addr As New CCDA.AddressObjStruct With {.OrganizationName = "Main Clinic", .Street1 = "1 Main St", .City = "Springfield", .State = "IL", .PostalCode = "62701", .Country = "US"}
         Dim patient As New CCDA.PatientObjStruct With {.PatientID = "P100", .FirstName = "Ann", .LastName = "Smith", .Title = "Ms", .SSN = "123-45-6789",
             .Address = addr, .Phone1 = New CCDA.PhoneObjStruct With {.Telephone = "555-0100"}, .BirthTime = "03/04/1970",
@@ -55,15 +56,15 @@ Public Class CcdaTests
 
         Dim c As New CCDA
         AddHandler c.SetOptions, AddressOf AnswerOptions
-        c.GenerateCDA(patient, provider, admin, encounter, New ArrayList,
+        Dim args As Object() = {patient, provider, admin, encounter, New ArrayList,
             L(Two(Function(n) New CCDA.ProblemsObjStruct With {.SNOMEDCode = "3827300" & n, .Description = "Problem" & n, .StartDate = "01/0" & n & "/2020", .EndDate = "", .Status = "Active", .StatusCode = "55561003", .StatusCodeSystem = "2.16.840.1.113883.6.96", .StatusCodeSystemName = "SNOMED CT"})),
             L(Two(Function(n) Med(n, "Medication"))),
             L(Two(Function(n) New CCDA.AllergyObjStruct With {.MedicationCode = "7980" & n, .CodeSystem = "RxNorm", .Medication = "Allergen" & n, .Reaction = "Hives", .ReactionCode = "247472004", .Status = "Active", .StatusCode = "55561003", .SeverityCode = "6736007", .StartDate = "01/0" & n & "/2019"})),
             L(Two(Function(n) New CCDA.LabResultObjStruct With {.LOINCCode = "2345-" & n, .TestName = "LabTest" & n, .ResultValue = "9" & n, .Unit = "mg/dL", .AbnormalFlag = "N", .NormalRange = "70-99", .TestDate = "01/0" & n & "/2024"})),
             L(Two(Function(n) New CCDA.SocialHistoryObjStruct With {.ElementDescription = "Smoking Status", .Description = "SmokingStatus" & n, .StartDate = "01/0" & n & "/2010", .EndDate = "", .Code = "26647100" & n, .CodeSystem = "2.16.840.1.113883.6.96"})),
             L(Two(Function(n) New CCDA.VitalSignsObjStruct With {.Description = "VitalSign" & n, .Value = "12" & n, .Unit = "mm[Hg]", .ObervationDate = "01/0" & n & "/2024", .Code = "8480-" & n, .CodeSystem = "2.16.840.1.113883.6.1"})),
-            L(Two(Function(n) New CCDA.ProcedureObjStruct With {.Description = "Procedure" & n, .StartDate = "01/0" & n & "/2023", .Code = "7366500" & n, .CodeSystem = "2.16.840.1.113883.6.96", .CodeSystemName = "SNOMED CT"})),
-            L(Two(Function(n) New CCDA.ImmunizationObjStruct With {.VaccineName = "Vaccine" & n, .VaccineDate = "01/0" & n & "/2022", .VaccineStatus = "completed", .Code = "8" & n, .CodeSystem = "2.16.840.1.113883.12.292", .CodeSystemName = "CVX", .DoseValue = "0.5", .DoseUnit = "mL"})),
+            L(Two(Function(n) New CCDA.ProcedureObjStruct With {.Description = "Procedure" & n, .StartDate = If(n = 1, "01/01/2023", "-"), .Code = "7366500" & n, .CodeSystem = "2.16.840.1.113883.6.96", .CodeSystemName = "SNOMED CT"})),
+            L(Two(Function(n) New CCDA.ImmunizationObjStruct With {.VaccineName = "Vaccine" & n, .VaccineDate = "01/0" & n & "/2022", .VaccineStatus = "completed", .Code = "8" & n, .CodeSystem = "2.16.840.1.113883.12.292", .CodeSystemName = "CVX", .DoseValue = "0.5", .DoseUnit = "mL", .RefusalCode = If(n = 2, "PATOBJ", ""), .RefusalDescription = If(n = 2, "Patient objection", "")})),
             L(Two(Function(n) New CCDA.FunctionalStatusObjStruct With {.Description = "Functional" & n, .Code = "10583000" & n, .CodeSystem = "2.16.840.1.113883.6.96", .StartDate = "01/0" & n & "/2024", .Status = "Active", .IsCognitive = (n = 2)})),
             L(Two(Function(n) New CCDA.EncounterDiagnosisObjStruct With {.Description = "Diagnosis" & n, .Code = "4465400" & n, .CodeSystem = "2.16.840.1.113883.6.96", .CodeSystemName = "SNOMED CT", .StartDate = "01/15/2024", .Status = "Active"})),
             L(Two(Function(n) New CCDA.CarePlanObjStruct With {.DescriptionType = "Goal", .Description = "CarePlan" & n, .Code = "40938900" & n, .CodeSystem = "2.16.840.1.113883.6.96", .StartDate = "02/0" & n & "/2024", .Status = "active", .Instructions = "Walk"})),
@@ -74,7 +75,10 @@ Public Class CcdaTests
             L(Two(Function(n) New CCDA.DiagnosticTestPendingObjStruct With {.Description = "PendingTest" & n, .StartDate = "01/15/2024", .TestCode = "4548-" & n, .CodeSystem = "2.16.840.1.113883.6.1", .CodeSystemName = "LOINC"})),
             L(Two(Function(n) New CCDA.InstructionObjStruct With {.Description = "DecisionAid" & n, .StartDate = "01/15/2024", .ExternalLink = "http://example.org/aid" & n})),
             L(Two(Function(n) New CCDA.ReferralObjStruct With {.Description = "VisitReason" & n})),
-            L(Two(Function(n) Med(n, "Administered"))))
+            L(Two(Function(n) Med(n, "Administered")))}
+        For t = 1 To times
+            GetType(CCDA).GetMethod("GenerateCDA").Invoke(c, args)
+        Next
         Return c
     End Function
 
@@ -162,6 +166,49 @@ Public Class CcdaTests
         Finally
             IO.File.Delete(path)
         End Try
+    End Sub
+
+    Private Shared Function Values(node As XmlNode, xpath As String) As String()
+        Return node.SelectNodes(xpath, Ns(node.OwnerDocument)).Cast(Of XmlNode).Select(Function(n) n.Value).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub Entries_CarryTheirOwnIdsCodesAndTimes()
+        Dim d = Load(Build().OutputString())
+        Dim m = Ns(d)
+        ' Coded problems are not flagged NI, have ids of their own and refer to their status.
+        Dim problems = Section(d, "PROBLEMS").SelectNodes("h:entry/h:act/h:entryRelationship/h:observation", m).Cast(Of XmlNode).ToList()
+        Assert.Equal(2, problems.Count)
+        Assert.All(problems, Sub(o) Assert.Null(o.Attributes("nullFlavor")))
+        Assert.Equal(2, problems.Select(Function(o) o.SelectSingleNode("h:id/@root", m).Value).Distinct().Count())
+        Assert.All(problems, Sub(o) Assert.Equal("REFR", o.SelectSingleNode("h:entryRelationship/@typeCode", m).Value))
+        ' Times end in a four-digit offset: the medications', the allergies' and the document's.
+        Dim times = Values(Section(d, "MEDICATIONS"), "h:entry/h:substanceAdministration/h:effectiveTime/h:low/@value").
+            Concat(Values(Section(d, "ALLERGIES, ADVERSE REACTIONS, ALERTS"), "h:entry/h:act/h:effectiveTime/h:low/@value")).
+            Concat(Values(d.DocumentElement, "h:effectiveTime/@value")).ToList()
+        Assert.Equal(5, times.Count)
+        Assert.All(times, Sub(t) Assert.Matches("^\d{14}[+-]\d{4}$", t))
+        ' Vital sign observations have ids of their own; referrals' performers a real id root.
+        Assert.Equal(2, Values(Section(d, "VITAL SIGNS"), "h:entry/h:organizer/h:component/h:observation/h:id/@extension").Distinct().Count())
+        Assert.Empty(d.SelectNodes("//h:id[@root='" & Guid.Empty.ToString() & "']", m))
+        ' A procedure dated "-" has no start time.
+        Assert.Equal({"20230101"}, Values(Section(d, "PROCEDURES"), "h:entry/h:procedure/h:effectiveTime/h:low/@value"))
+        ' Scheduled and pending tests name their code system.
+        For Each code In {"2093-1", "4548-2"}
+            Assert.Equal("2.16.840.1.113883.6.1", Section(d, "PLAN OF CARE").SelectSingleNode("h:entry//h:code[@code='" & code & "']/@codeSystem", m).Value)
+        Next
+        ' The refused vaccine is negated.
+        Assert.Equal({"false", "true"}, Values(Section(d, "IMMUNIZATIONS"), "h:entry/h:substanceAdministration/@negationInd"))
+        ' Each document has an id of its own.
+        Assert.NotEqual(Values(d.DocumentElement, "h:id/@extension").Single(), Values(Load(Build().OutputString()).DocumentElement, "h:id/@extension").Single())
+    End Sub
+
+    <Fact>
+    Public Sub GeneratingAgainWithTheSameLists_KeepsTheirEntries()
+        Dim d = Load(Build(times:=2).OutputString())
+        AssertRows(d, "PROBLEMS", "Problem1", "Problem2")
+        AssertCoded(d, "MEDICATIONS", "314001", "314002")
+        AssertRows(d, "REASON FOR VISIT", "VisitReason1", "VisitReason2")
     End Sub
 
     <Fact>

@@ -27,6 +27,7 @@ Public Class DataPortability
             StartDt = Me.dtpFromDate.Value.ToShortDateString
             EndDt = Me.dtpToDate.Value.ToShortDateString
             Options = New Options(aPatientIds, StartDt, EndDt)
+            Options.Dispose()
             HourGlass(False)
             aMessage.Close()
         Else

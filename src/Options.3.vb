@@ -46,7 +46,7 @@ Partial Public Class Options
                            ByRef bPatientSSN As Boolean, ByRef bInstructions As Boolean, ByRef bFutureAppointments As Boolean, _
                            ByRef bFutureScheduledTest As Boolean, ByRef bDiagnosticTestPending As Boolean, _
                            ByRef bRecommendedAids As Boolean, ByRef bMedicationsAdministered As Boolean)
-        StartDt = cmbToDt.Text
+        StartDt = cmbFromDt.Text
         EndDt = cmbToDt.Text
 
         bPatientName = cbPatientName.Checked
@@ -259,6 +259,7 @@ Partial Public Class Options
 
         Catch ex As Exception
             MessageBox.Show("Failed to retrieve cda save path. Error 6997")
+            Exit Sub
 
         Finally
             ' Also closes the reader when the query throws. Calling Close on a reader that is
@@ -316,7 +317,7 @@ Partial Public Class Options
                     End If
 
                     Dim problemObj As New CCDA.ProblemsObjStruct
-                    problemObj.ICD9Code = sNullToEmpty(rdr("is_icd10"))
+                    problemObj.ICD9Code = sNullToEmpty(rdr("code"))
                     ' The SNOMED id is read as a 64-bit value, so ids beyond the Int32 range keep
                     ' all their digits.
                     Dim longint As Long = bigintNullToEmpty(rdr("snomed_ct_id"))

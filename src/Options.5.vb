@@ -210,7 +210,7 @@ Partial Public Class Options
                                 vsObj.Description = "Height"
                                 ' Height is reported in inches: 5 feet 7 inches gives 5 * 12 + 7 =
                                 ' 67, and the format "###.##" prints that as "67".
-                                intFeet = CInt(sNullToEmpty(dr("vital_height_feet"))) * 12 + CInt(sNullToEmpty(dr("vital_height_inches")))
+                                intFeet = CInt(sNullToEmpty(dr("vital_height_feet"))) * 12 + CInt(Val(sNullToEmpty(dr("vital_height_inches"))))
                                 vsObj.Value = intFeet.ToString("###.##")
                                 vsObj.Unit = "in"
                                 vsObj.ObervationDate = dtNullToUNK(dr("visit_date"))
@@ -487,9 +487,9 @@ Partial Public Class Options
               "And v.patient_id = " & Me.PatientId.ToString & " and v.visit_id=" & VisitId.ToString & " and v.visit_date=pED.onset_dt order by v.visit_date DESC"
             dr = dbHelper.ExecuteReader(gDBConnection1, CommandType.Text, sSql)
             Do While dr.Read
-                ' The skip tests dc.description and dc.code, but the code written out comes from
-                ' pED.snomed_ct_id.
-                If dr.IsDBNull(2) Or dr.IsDBNull(3) Then
+                ' The skip tests dc.description, dc.code and pED.snomed_ct_id, the code written
+                ' out.
+                If dr.IsDBNull(2) Or dr.IsDBNull(3) Or dr.IsDBNull(5) Then
                     'do nothing    
                 Else
                     Dim eObj As New CCDA.EncounterDiagnosisObjStruct

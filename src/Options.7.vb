@@ -236,7 +236,7 @@ Partial Public Class Options
     End Sub
     Private Sub btnDecline_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDecline.Click
         Dim sSQL As String
-        If cmbFromDt.Text <> "" Or cmbToDt.Text <> "" Then
+        If cmbFromDt.Text <> "" And cmbToDt.Text <> "" Then
             Dim days As Integer = CInt(WorkingDays(CDate(cmbToDt.Text), Now.Date))
             sSQL = "INSERT INTO patient_communication (patient_id, communication_id, communication_type, create_dt, request_dt, success, business_days) values "
             sSQL = sSQL & " (" & gnCurrentPatientId.ToString & ", " & GetKey("patient_communication", "communication_id").ToString & ", 'SUMM', '" & Today.ToString("u").Substring(0, 10) & "', '" & cmbToDt.Text & "', 'Y'," & days.ToString() & ")"
@@ -314,7 +314,7 @@ Partial Public Class Options
         AllInfoProvided = True
         Dim bAllDataIsPresent As Boolean = True
         Dim bSectionsValid As Boolean
-        Dim caseProviderId As Integer = CInt(aCaseProviderId(cmbCases.SelectedIndex))
+        Dim caseProviderId As Integer = If(cmbCases.SelectedIndex < 0, 0, CInt(aCaseProviderId(cmbCases.SelectedIndex)))
 
         If rbSummaryOfCare.Checked = True Then
             bSectionsValid = IsSummaryOfCareValid()
@@ -533,7 +533,7 @@ Partial Public Class Options
         DiagnosisHasSnomed = True
         Dim sSQL As String
 
-        Dim selectedVisitId As Integer = CInt(aVisitIds(cmbToDt.SelectedIndex))
+        Dim selectedVisitId As Integer = If(cmbToDt.SelectedIndex < 0, 0, CInt(aVisitIds(cmbToDt.SelectedIndex)))
         If selectedVisitId > 0 Then
             Try
                 sSQL = "SELECT snomed_ct_id FROM visits a, phys_exam_diagnosis b WHERE a.patient_id = " & gnCurrentPatientId.ToString & " and a.visit_id = '" & selectedVisitId.ToString & "' and a.visit_id = b.visit_id and snomed_ct_id is null "
@@ -544,6 +544,7 @@ Partial Public Class Options
                 dr.Close()
             Catch ex As Exception
                 MessageBox.Show(ex.ToString())
+                DiagnosisHasSnomed = False
             Finally
                 If Not dr Is Nothing Then
                     dr.Close()

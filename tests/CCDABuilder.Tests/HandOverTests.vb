@@ -65,6 +65,19 @@ Public Class HandOverTests
     End Sub
 
     <Fact>
+    Public Sub SendingWithoutAVisitAsksForTheDates()
+        Dim noDates As String = "Please select the From and To dates before proceeding to create the CCDA Document."
+        ' HealthVault on patient 1's case without visits; Direct for patient 3, who has no cases.
+        Dim f = OpenOptions(1, Nothing)
+        Control(Of ComboBox)(f, "cmbCases").SelectedIndex = 1
+        Assert.Equal({noDates}, Answering(Sub() Click(f, "btnHv")))
+        f = OpenOptions(3, Nothing)
+        Assert.Equal({noDates}, Answering(Sub() Click(f, "btnDirectSend")))
+        Assert.Empty(Application.OpenForms.OfType(Of HealthVaultConnect)())
+        Assert.Empty(Application.OpenForms.OfType(Of SendDirectEmail)())
+    End Sub
+
+    <Fact>
     Public Sub DataPortabilityWritesAFullDocumentForEveryPatient()
         Open()
         Dim p As New DataPortability()

@@ -65,6 +65,7 @@ Public Class OptionsTests
     <Fact>
     Public Sub CreatingAClinicalSummarySavesTheVisitsDocumentAndAnAuditRow()
         Dim f = OpenOptions(1, Nothing)
+        Control(Of ComboBox)(f, "cmbFromDt").SelectedIndex = 0
         Dim before = Snapshot()
         Dim audits = CInt(Scalar("SELECT count(*) FROM audit_log WHERE action = 'Create File'"))
         Dim texts = Answering(Sub() Click(f, "pbCreate"), "Yes")
@@ -81,6 +82,9 @@ Public Class OptionsTests
         For Each outside In {"Toradol", "Earlier follow-up", "Complete blood count"}
             Assert.DoesNotContain(outside, xml)
         Next
+        ' The chosen range, and the last visit's height of 5 feet with no inches.
+        Assert.Matches("<serviceEvent [^>]*>\s*<effectiveTime [^>]*>\s*<low value=""20241202000000[+-]\d{4}"" [^>]*/>\s*<high value=""20241216000000[+-]\d{4}""", xml)
+        Assert.Contains("value=""60"" unit=""in""", xml)
         Assert.Equal(audits + 1, CInt(Scalar("SELECT count(*) FROM audit_log WHERE action = 'Create File'")))
         f.Close()
         Dim rc = Application.OpenForms.OfType(Of Melralin.Solutions.chirowrite.patientactivities.RecordCommunication)().Single()

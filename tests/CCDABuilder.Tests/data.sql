@@ -94,9 +94,10 @@ INSERT INTO patient_complaints (visit_id, image_areas_id, severity, overall_comm
     (103, 1, 'Moderate', 'Pain when bending'),
     (101, 2, 'Mild', 'Tingling down the leg');
 
+-- The last visit's height has feet but no inches.
 INSERT INTO phy_exam_vital_men_post (visit_id, vital_height_feet, vital_height_inches, vital_weight, vital_bp_part1, vital_bp_part2, vital_bmi_score) VALUES
     (101, '5', '6', 152, '128', '82', '24.5'),
-    (103, '5', '6', 150, '124', '80', '24.2');
+    (103, '5', NULL, 150, '124', '80', '24.2');
 
 INSERT INTO cpt_codes (cpt_code_id, description, cpt_code) VALUES
     (1, 'Office visit, established patient', '99213'),

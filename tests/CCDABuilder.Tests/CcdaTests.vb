@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports System.Xml
 Imports CCDABuilder
 
-' Job 12: the CCDA class used directly (GenerateCDA, OutputString, SaveCDA, LoadCDA).
+' The CCDA class used directly (GenerateCDA, OutputString, SaveCDA, LoadCDA).
 Public Class CcdaTests
 
     Private Const V3 As String = "urn:hl7-org:v3"

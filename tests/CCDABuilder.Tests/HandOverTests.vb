@@ -3,7 +3,7 @@ Imports Melralin.Solutions.chirowrite.patientactivities
 Imports Melralin.Solutions.Globals
 Imports CCDABuilder
 
-' Jobs 9 to 11: the document handed to HealthVault and Direct, and the Data Portability export.
+' The document handed to HealthVault and Direct, and the Data Portability export.
 Public Class HandOverTests
     Implements IDisposable
 

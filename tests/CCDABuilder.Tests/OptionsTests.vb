@@ -1,6 +1,6 @@
 Imports CCDABuilder
 
-' Jobs 1 to 8: the Options window for a patient, as the start opens it.
+' The Options window for a patient, as the start opens it.
 Public Class OptionsTests
     Implements IDisposable
 

@@ -35,22 +35,22 @@ Partial Public Class CCDA
         ' When bPatientName is False, the name parts are created without text. The name is then
         ' not attached at all, because patient.name is set only under the same flag further down.
         If bPatientName Then
-            DirectCast(xmlPatientName.Items(0), CDAR2Net.base.BIN).Text = New String(0) {}
-            DirectCast(xmlPatientName.Items(0), CDAR2Net.base.BIN).Text(0) = oPatientObj.Title
+            xmlPatientName.Items(0).Text = New String(0) {}
+            xmlPatientName.Items(0).Text(0) = oPatientObj.Title
         End If
         xmlPatientName.Items(1) = New CDAR2Net.base.enfamily
         If bPatientName Then
             xmlPatientName.Items(1).qualifier = New String(0) {}
             xmlPatientName.Items(1).qualifier(0) = "BR"
-            DirectCast(xmlPatientName.Items(1), CDAR2Net.base.BIN).Text = New String(0) {}
-            DirectCast(xmlPatientName.Items(1), CDAR2Net.base.BIN).Text(0) = oPatientObj.LastName
+            xmlPatientName.Items(1).Text = New String(0) {}
+            xmlPatientName.Items(1).Text(0) = oPatientObj.LastName
         End If
         xmlPatientName.Items(2) = New CDAR2Net.base.engiven
         If bPatientName Then
             xmlPatientName.Items(2).qualifier = New String(0) {}
             xmlPatientName.Items(2).qualifier(0) = "CL"
-            DirectCast(xmlPatientName.Items(2), CDAR2Net.base.BIN).Text = New String(0) {}
-            DirectCast(xmlPatientName.Items(2), CDAR2Net.base.BIN).Text(0) = oPatientObj.FirstName
+            xmlPatientName.Items(2).Text = New String(0) {}
+            xmlPatientName.Items(2).Text(0) = oPatientObj.FirstName
         End If
         '------------------------------------
         'addr
@@ -66,43 +66,43 @@ Partial Public Class CCDA
         ' when empty. Street2 gets an element only when present, so slot 1 stays Nothing
         ' otherwise. In VB, <> "" also treats Nothing as empty.
         If oPatientObj.Address.Street1 <> "" Then
-            DirectCast(xmlPatientAddr.Items(0), CDAR2Net.base.BIN).Text = New String(0) {}
-            DirectCast(xmlPatientAddr.Items(0), CDAR2Net.base.BIN).Text(0) = oPatientObj.Address.Street1
+            xmlPatientAddr.Items(0).Text = New String(0) {}
+            xmlPatientAddr.Items(0).Text(0) = oPatientObj.Address.Street1
         Else
-            DirectCast(xmlPatientAddr.Items(0), CDAR2Net.base.ANY).nullFlavor = "NI"
+            xmlPatientAddr.Items(0).nullFlavor = "NI"
         End If
         If oPatientObj.Address.Street2 <> "" Then
             xmlPatientAddr.Items(1) = New CDAR2Net.base.adxpstreetAddressLine
-            DirectCast(xmlPatientAddr.Items(1), CDAR2Net.base.BIN).Text = New String(0) {}
-            DirectCast(xmlPatientAddr.Items(1), CDAR2Net.base.BIN).Text(0) = oPatientObj.Address.Street2
+            xmlPatientAddr.Items(1).Text = New String(0) {}
+            xmlPatientAddr.Items(1).Text(0) = oPatientObj.Address.Street2
         End If
         xmlPatientAddr.Items(2) = New CDAR2Net.base.adxpcity
         If oPatientObj.Address.City <> "" Then
-            DirectCast(xmlPatientAddr.Items(2), CDAR2Net.base.BIN).Text = New String(0) {}
-            DirectCast(xmlPatientAddr.Items(2), CDAR2Net.base.BIN).Text(0) = oPatientObj.Address.City
+            xmlPatientAddr.Items(2).Text = New String(0) {}
+            xmlPatientAddr.Items(2).Text(0) = oPatientObj.Address.City
         Else
-            DirectCast(xmlPatientAddr.Items(2), CDAR2Net.base.ANY).nullFlavor = "NI"
+            xmlPatientAddr.Items(2).nullFlavor = "NI"
         End If
         xmlPatientAddr.Items(3) = New CDAR2Net.base.adxpstate
         If oPatientObj.Address.State <> "" Then
-            DirectCast(xmlPatientAddr.Items(3), CDAR2Net.base.BIN).Text = New String(0) {}
-            DirectCast(xmlPatientAddr.Items(3), CDAR2Net.base.BIN).Text(0) = oPatientObj.Address.State
+            xmlPatientAddr.Items(3).Text = New String(0) {}
+            xmlPatientAddr.Items(3).Text(0) = oPatientObj.Address.State
         Else
-            DirectCast(xmlPatientAddr.Items(3), CDAR2Net.base.ANY).nullFlavor = "NI"
+            xmlPatientAddr.Items(3).nullFlavor = "NI"
         End If
         xmlPatientAddr.Items(4) = New CDAR2Net.base.adxppostalCode
         If oPatientObj.Address.PostalCode <> "" Then
-            DirectCast(xmlPatientAddr.Items(4), CDAR2Net.base.BIN).Text = New String(0) {}
-            DirectCast(xmlPatientAddr.Items(4), CDAR2Net.base.BIN).Text(0) = oPatientObj.Address.PostalCode
+            xmlPatientAddr.Items(4).Text = New String(0) {}
+            xmlPatientAddr.Items(4).Text(0) = oPatientObj.Address.PostalCode
         Else
-            DirectCast(xmlPatientAddr.Items(4), CDAR2Net.base.ANY).nullFlavor = "NI"
+            xmlPatientAddr.Items(4).nullFlavor = "NI"
         End If
         xmlPatientAddr.Items(5) = New CDAR2Net.base.adxpcountry
         If oPatientObj.Address.Country <> "" Then
-            DirectCast(xmlPatientAddr.Items(5), CDAR2Net.base.BIN).Text = New String(0) {}
-            DirectCast(xmlPatientAddr.Items(5), CDAR2Net.base.BIN).Text(0) = oPatientObj.Address.Country
+            xmlPatientAddr.Items(5).Text = New String(0) {}
+            xmlPatientAddr.Items(5).Text(0) = oPatientObj.Address.Country
         Else
-            DirectCast(xmlPatientAddr.Items(5), CDAR2Net.base.ANY).nullFlavor = "NI"
+            xmlPatientAddr.Items(5).nullFlavor = "NI"
         End If
 
         '------------------------------------
@@ -117,19 +117,20 @@ Partial Public Class CCDA
             xmlPatientTelecom.use(0) = "HP"
             xmlPatientTelecom.value = "tel:" + oPatientObj.Phone1.Telephone 'telecom
         Else
-            DirectCast(xmlPatientTelecom, CDAR2Net.base.ANY).nullFlavor = "NI"
+            xmlPatientTelecom.nullFlavor = "NI"
         End If
 
         '------------------------------------
         'Name
         '------------------------------------
-        Dim xmlOrgName As CDAR2Net.base.ON = New CDAR2Net.base.ON
+        Dim xmlProviderName As CDAR2Net.base.ON = New CDAR2Net.base.ON
 
-        ' xmlOrgName takes the provider's Name and is passed only to the body section routines.
-        ' The header organisations use xmlOrgName1, which is built from Address.OrganizationName.
+        ' xmlProviderName takes the provider's Name and is passed only to the body section
+        ' routines. The header organisations use xmlOrgName, which is built from
+        ' Address.OrganizationName.
         If bProviderInfo Then
-            DirectCast(xmlOrgName, CDAR2Net.base.EN).Text = New String(0) {}
-            DirectCast(xmlOrgName, CDAR2Net.base.EN).Text(0) = oProviderObj.Name
+            xmlProviderName.Text = New String(0) {}
+            xmlProviderName.Text(0) = oProviderObj.Name
         End If
         '------------------------------------
         'telecom
@@ -147,19 +148,19 @@ Partial Public Class CCDA
                 xmlOrgTelecom.use(0) = "WP"
                 xmlOrgTelecom.value = "tel:" + oProviderObj.Phone1.Telephone 'telecom
             Else
-                DirectCast(xmlOrgTelecom, CDAR2Net.base.ANY).nullFlavor = "NI"
+                xmlOrgTelecom.nullFlavor = "NI"
             End If
         End If
         '------------------------------------
         'Name
         '------------------------------------
-        Dim xmlOrgName1 As CDAR2Net.base.ON = New CDAR2Net.base.ON
+        Dim xmlOrgName As CDAR2Net.base.ON = New CDAR2Net.base.ON
 
         ' Every header organisation uses this instance (patient's provider, author, informant,
         ' custodian, legal authenticator), so all of them show the same name text.
         If bProviderInfo Then
-            DirectCast(xmlOrgName1, CDAR2Net.base.EN).Text = New String(0) {}
-            DirectCast(xmlOrgName1, CDAR2Net.base.EN).Text(0) = oProviderObj.Address.OrganizationName
+            xmlOrgName.Text = New String(0) {}
+            xmlOrgName.Text(0) = oProviderObj.Address.OrganizationName
         End If
         '------------------------------------
         'addr
@@ -175,53 +176,53 @@ Partial Public Class CCDA
             ' The organisation address follows the same per-part rule as the patient address: "NI"
             ' for an empty part, and slot 1 is left Nothing when Street2 is empty.
             If oProviderObj.Address.Street1 <> "" Then
-                DirectCast(xmlOrgAddress.Items(0), CDAR2Net.base.BIN).Text = New String(0) {}
-                DirectCast(xmlOrgAddress.Items(0), CDAR2Net.base.BIN).Text(0) = oProviderObj.Address.Street1
+                xmlOrgAddress.Items(0).Text = New String(0) {}
+                xmlOrgAddress.Items(0).Text(0) = oProviderObj.Address.Street1
             Else
-                DirectCast(xmlOrgAddress.Items(0), CDAR2Net.base.ANY).nullFlavor = "NI"
+                xmlOrgAddress.Items(0).nullFlavor = "NI"
             End If
         End If
         If bProviderInfo Then
             If oProviderObj.Address.Street2 <> "" Then
                 xmlOrgAddress.Items(1) = New CDAR2Net.base.adxpstreetAddressLine
-                DirectCast(xmlOrgAddress.Items(1), CDAR2Net.base.BIN).Text = New String(0) {}
-                DirectCast(xmlOrgAddress.Items(1), CDAR2Net.base.BIN).Text(0) = oProviderObj.Address.Street2
+                xmlOrgAddress.Items(1).Text = New String(0) {}
+                xmlOrgAddress.Items(1).Text(0) = oProviderObj.Address.Street2
             End If
         End If
         If bProviderInfo Then
             xmlOrgAddress.Items(2) = New CDAR2Net.base.adxpcity
             If oProviderObj.Address.City <> "" Then
-                DirectCast(xmlOrgAddress.Items(2), CDAR2Net.base.BIN).Text = New String(0) {}
-                DirectCast(xmlOrgAddress.Items(2), CDAR2Net.base.BIN).Text(0) = oProviderObj.Address.City
+                xmlOrgAddress.Items(2).Text = New String(0) {}
+                xmlOrgAddress.Items(2).Text(0) = oProviderObj.Address.City
             Else
-                DirectCast(xmlOrgAddress.Items(2), CDAR2Net.base.ANY).nullFlavor = "NI"
+                xmlOrgAddress.Items(2).nullFlavor = "NI"
             End If
         End If
         If bProviderInfo Then
             xmlOrgAddress.Items(3) = New CDAR2Net.base.adxpstate
             If oProviderObj.Address.State <> "" Then
-                DirectCast(xmlOrgAddress.Items(3), CDAR2Net.base.BIN).Text = New String(0) {}
-                DirectCast(xmlOrgAddress.Items(3), CDAR2Net.base.BIN).Text(0) = oProviderObj.Address.State
+                xmlOrgAddress.Items(3).Text = New String(0) {}
+                xmlOrgAddress.Items(3).Text(0) = oProviderObj.Address.State
             Else
-                DirectCast(xmlOrgAddress.Items(3), CDAR2Net.base.ANY).nullFlavor = "NI"
+                xmlOrgAddress.Items(3).nullFlavor = "NI"
             End If
         End If
         If bProviderInfo Then
             xmlOrgAddress.Items(4) = New CDAR2Net.base.adxppostalCode
             If oProviderObj.Address.PostalCode <> "" Then
-                DirectCast(xmlOrgAddress.Items(4), CDAR2Net.base.BIN).Text = New String(0) {}
-                DirectCast(xmlOrgAddress.Items(4), CDAR2Net.base.BIN).Text(0) = oProviderObj.Address.PostalCode
+                xmlOrgAddress.Items(4).Text = New String(0) {}
+                xmlOrgAddress.Items(4).Text(0) = oProviderObj.Address.PostalCode
             Else
-                DirectCast(xmlOrgAddress.Items(4), CDAR2Net.base.ANY).nullFlavor = "NI"
+                xmlOrgAddress.Items(4).nullFlavor = "NI"
             End If
         End If
         If bProviderInfo Then
             xmlOrgAddress.Items(5) = New CDAR2Net.base.adxpcountry
             If oProviderObj.Address.Country <> "" Then
-                DirectCast(xmlOrgAddress.Items(5), CDAR2Net.base.BIN).Text = New String(0) {}
-                DirectCast(xmlOrgAddress.Items(5), CDAR2Net.base.BIN).Text(0) = oProviderObj.Address.Country
+                xmlOrgAddress.Items(5).Text = New String(0) {}
+                xmlOrgAddress.Items(5).Text(0) = oProviderObj.Address.Country
             Else
-                DirectCast(xmlOrgAddress.Items(5), CDAR2Net.base.ANY).nullFlavor = "NI"
+                xmlOrgAddress.Items(5).nullFlavor = "NI"
             End If
         End If
 
@@ -236,20 +237,20 @@ Partial Public Class CCDA
         xmlAdminName = New CDAR2Net.base.PN
         xmlAdminName.Items = New CDAR2Net.base.ENXP(2) {}
         xmlAdminName.Items(0) = New CDAR2Net.base.enprefix
-        DirectCast(xmlAdminName.Items(0), CDAR2Net.base.BIN).Text = New String(0) {}
-        DirectCast(xmlAdminName.Items(0), CDAR2Net.base.BIN).Text(0) = oAdminPersonObj.Title
+        xmlAdminName.Items(0).Text = New String(0) {}
+        xmlAdminName.Items(0).Text(0) = oAdminPersonObj.Title
         xmlAdminName.Items(1) = New CDAR2Net.base.enfamily
-        DirectCast(xmlAdminName.Items(1), CDAR2Net.base.BIN).Text = New String(0) {}
-        DirectCast(xmlAdminName.Items(1), CDAR2Net.base.BIN).Text(0) = oAdminPersonObj.LastName
+        xmlAdminName.Items(1).Text = New String(0) {}
+        xmlAdminName.Items(1).Text(0) = oAdminPersonObj.LastName
         xmlAdminName.Items(2) = New CDAR2Net.base.engiven
-        DirectCast(xmlAdminName.Items(2), CDAR2Net.base.BIN).Text = New String(0) {}
-        DirectCast(xmlAdminName.Items(2), CDAR2Net.base.BIN).Text(0) = oAdminPersonObj.FirstName
+        xmlAdminName.Items(2).Text = New String(0) {}
+        xmlAdminName.Items(2).Text(0) = oAdminPersonObj.FirstName
 
 
         '------------------------------------
         'addr
         '------------------------------------
-        Dim xmlAuthorAddress As CDAR2Net.base.AD = New CDAR2Net.base.AD
+        Dim xmlAuthorAddress As CDAR2Net.base.AD
 
         ' This assigns the reference and does not copy. The author, informant, legal
         ' authenticator, service-event performers and every representedOrganization address all
@@ -258,7 +259,7 @@ Partial Public Class CCDA
         '------------------------------------
         'telecom
         '------------------------------------
-        Dim xmlAuthorTelecom As CDAR2Net.base.TEL = New CDAR2Net.base.TEL
+        Dim xmlAuthorTelecom As CDAR2Net.base.TEL
 
         ' As with the address, this is the same TEL instance as xmlOrgTelecom. It is shared by
         ' every organisation, author, informant and performer telecom in the header and is also
@@ -329,8 +330,8 @@ Partial Public Class CCDA
         'title
         '------------------------------------
         doc.title = New CDAR2Net.base.ST
-        DirectCast(doc.title, CDAR2Net.base.BIN).Text = New String(0) {}
-        DirectCast(doc.title, CDAR2Net.base.BIN).Text(0) = "Continuity of Care Document"
+        doc.title.Text = New String(0) {}
+        doc.title.Text(0) = "Continuity of Care Document"
         '------------------------------------
         'effectiveTime
         '------------------------------------
@@ -506,7 +507,7 @@ Partial Public Class CCDA
                 '------------------------------------
                 doc.recordTarget(0).patientRole.providerOrganization.name = New CDAR2Net.base.ON(0) {}
                 doc.recordTarget(0).patientRole.providerOrganization.name(0) = New CDAR2Net.base.ON
-                doc.recordTarget(0).patientRole.providerOrganization.name(0) = xmlOrgName1
+                doc.recordTarget(0).patientRole.providerOrganization.name(0) = xmlOrgName
                 '------------------------------------
                 'telecom
                 '------------------------------------
@@ -581,7 +582,7 @@ Partial Public Class CCDA
             '------------------------------------
             doc.author(0).assignedAuthor.representedOrganization.name = New CDAR2Net.base.ON(0) {}
             doc.author(0).assignedAuthor.representedOrganization.name(0) = New CDAR2Net.base.ON
-            doc.author(0).assignedAuthor.representedOrganization.name(0) = xmlOrgName1
+            doc.author(0).assignedAuthor.representedOrganization.name(0) = xmlOrgName
             '------------------------------------
             'telecom
             '------------------------------------
@@ -643,9 +644,9 @@ Partial Public Class CCDA
             'name
             '------------------------------------
             assignedEntity.representedOrganization.name = New CDAR2Net.base.ON(0) {}
-            ' The name element is set straight to the shared xmlOrgName1 instance, without a new
+            ' The name element is set straight to the shared xmlOrgName instance, without a new
             ' ON being created first as in the other organisations.
-            assignedEntity.representedOrganization.name(0) = xmlOrgName1
+            assignedEntity.representedOrganization.name(0) = xmlOrgName
             '------------------------------------
             'addr
             '------------------------------------
@@ -689,7 +690,7 @@ Partial Public Class CCDA
             'name
             '------------------------------------
             doc.custodian.assignedCustodian.representedCustodianOrganization.name = New CDAR2Net.base.ON
-            doc.custodian.assignedCustodian.representedCustodianOrganization.name = xmlOrgName1
+            doc.custodian.assignedCustodian.representedCustodianOrganization.name = xmlOrgName
             '------------------------------------
             'telecom
             '------------------------------------
@@ -763,7 +764,7 @@ Partial Public Class CCDA
             '------------------------------------
             xmlAutheticatorAssignedEntity.representedOrganization.name = New CDAR2Net.base.ON(0) {}
             xmlAutheticatorAssignedEntity.representedOrganization.name(0) = New CDAR2Net.base.ON
-            xmlAutheticatorAssignedEntity.representedOrganization.name(0) = xmlOrgName1
+            xmlAutheticatorAssignedEntity.representedOrganization.name(0) = xmlOrgName
             '------------------------------------
             'addr
             '------------------------------------
@@ -881,36 +882,36 @@ Partial Public Class CCDA
         representedOrganization.id(0).root = "1.3.6.1.4.1.21367.2005.3.100" 'id
         representedOrganization.id(0).extension = "0001"
 
-        ' The primary performer's organisation name is the composed text below, not xmlOrgName1,
+        ' The primary performer's organisation name is the composed text below, not xmlOrgName,
         ' so it can differ from the other header organisations. When bProviderInfo is False, the
         ' organisation keeps only its fixed id.
         If bProviderInfo Then
-            Dim providername As String = ""
+            Dim providerOrgText As String = ""
             ' The composed organisation text is built only when OrganizationName is non-empty;
             ' otherwise the name is written as an empty string. For example, OrganizationName "A",
             ' Street1 "B", PostalCode "C" and phone "D" give "A, B, C, Tel: D". Country is never
             ' part of the text.
             If oProviderObj.Address.OrganizationName <> "" Then
-                providername = oProviderObj.Address.OrganizationName
+                providerOrgText = oProviderObj.Address.OrganizationName
                 If oProviderObj.Address.Street1 <> "" Then
-                    providername += ", " + oProviderObj.Address.Street1
+                    providerOrgText += ", " + oProviderObj.Address.Street1
                 End If
                 If oProviderObj.Address.Street2 <> "" Then
-                    providername += ", " + oProviderObj.Address.Street2
+                    providerOrgText += ", " + oProviderObj.Address.Street2
                 End If
                 If oProviderObj.Address.City <> "" Then
-                    providername += ", " + oProviderObj.Address.City
+                    providerOrgText += ", " + oProviderObj.Address.City
                 End If
                 If oProviderObj.Address.State <> "" Then
-                    providername += ", " + oProviderObj.Address.State
+                    providerOrgText += ", " + oProviderObj.Address.State
                 End If
                 If oProviderObj.Address.PostalCode <> "" Then
-                    providername += ", " + oProviderObj.Address.PostalCode
+                    providerOrgText += ", " + oProviderObj.Address.PostalCode
                 End If
                 ' A phone equal to the exact literal "__________@" is left out of the composed
                 ' text, the same as an empty phone.
                 If oProviderObj.Phone1.Telephone <> "" And oProviderObj.Phone1.Telephone <> "__________@" Then
-                    providername += ", Tel: " + oProviderObj.Phone1.Telephone
+                    providerOrgText += ", Tel: " + oProviderObj.Phone1.Telephone
                 End If
             End If
             '------------------------------------
@@ -919,8 +920,8 @@ Partial Public Class CCDA
             representedOrganization.name = New CDAR2Net.base.ON(0) {}
             representedOrganization.name(0) = New CDAR2Net.base.ON
 
-            DirectCast(representedOrganization.name(0), CDAR2Net.base.ON).Text = New String(0) {}
-            DirectCast(representedOrganization.name(0), CDAR2Net.base.EN).Text(0) = providername
+            representedOrganization.name(0).Text = New String(0) {}
+            representedOrganization.name(0).Text(0) = providerOrgText
 
             '------------------------------------
             'telecom
@@ -965,17 +966,12 @@ Partial Public Class CCDA
 
                 Dim itemCount As Integer = aAdditionalProviders.Count
 
-                Dim ServiceEvent1 As POCD_MT000040ServiceEvent
-                ServiceEvent1 = doc.documentationOf(0).serviceEvent
-
                 ' performer already holds the primary provider at index 0. ReDim Preserve with
                 ' upper bound itemCount gives itemCount + 1 slots and keeps index 0. For example,
-                ' 3 additional providers give indices 0 to 3. ServiceEvent1 is the same object as
-                ' doc.documentationOf(0).serviceEvent, so this resizes the document's own
-                ' performer array.
-                ReDim Preserve ServiceEvent1.performer(itemCount)
+                ' 3 additional providers give indices 0 to 3.
+                ReDim Preserve doc.documentationOf(0).serviceEvent.performer(itemCount)
 
-                Dim performerCount As Integer = 0
+                Dim performerIndex As Integer = 0
 
                 ' For Each converts each element to ProviderObjStruct. An element of any other
                 ' type throws InvalidCastException partway through, after the performer array has
@@ -985,15 +981,15 @@ Partial Public Class CCDA
                     ' therefore goes to index 1 and never overwrites the primary performer at
                     ' index 0, and the last one goes to itemCount, the upper bound set by the
                     ' ReDim above.
-                    performerCount = performerCount + 1
+                    performerIndex = performerIndex + 1
 
                     Dim xmlSerEvAssignedEntity2 As POCD_MT000040AssignedEntity
                     xmlSerEvAssignedEntity2 = New POCD_MT000040AssignedEntity
 
                     Dim addProviderName As CDAR2Net.base.PN
                     addProviderName = New CDAR2Net.base.PN
-                    DirectCast(addProviderName, CDAR2Net.base.EN).Text = New String(0) {}
-                    DirectCast(addProviderName, CDAR2Net.base.EN).Text(0) = provider.Name
+                    addProviderName.Text = New String(0) {}
+                    addProviderName.Text(0) = provider.Name
 
                     ' The id extension is provider.ProviderID, written as it is.
                     xmlSerEvAssignedEntity2.id = New CDAR2Net.base.II(0) {}
@@ -1025,9 +1021,9 @@ Partial Public Class CCDA
                     Dim addProviderAddress As String
 
                     addProviderAddress = ""
-                    ' The same composition rule as providername is used. The text stays empty when
-                    ' this provider's OrganizationName is empty, even if its street or city are
-                    ' set.
+                    ' The same composition rule as providerOrgText is used. The text stays empty
+                    ' when this provider's OrganizationName is empty, even if its street or city
+                    ' are set.
                     If provider.Address.OrganizationName <> "" Then
                         addProviderAddress = provider.Address.OrganizationName
                         If provider.Address.Street1 <> "" Then
@@ -1049,19 +1045,15 @@ Partial Public Class CCDA
                             addProviderAddress += ", Tel: " + provider.Phone1.Telephone
                         End If
                     End If
-                    Dim providerOrgName As CDAR2Net.base.ON
-                    providerOrgName = New CDAR2Net.base.ON
-                    DirectCast(providerOrgName, CDAR2Net.base.ON).Text = New String(0) {}
-                    DirectCast(providerOrgName, CDAR2Net.base.EN).Text(0) = provider.Name
 
                     xmlSerEvAssignedEntity2.representedOrganization.name = New CDAR2Net.base.ON(0) {}
                     xmlSerEvAssignedEntity2.representedOrganization.name(0) = New CDAR2Net.base.ON
-                    DirectCast(xmlSerEvAssignedEntity2.representedOrganization.name(0), CDAR2Net.base.EN).Text = New String(0) {}
+                    xmlSerEvAssignedEntity2.representedOrganization.name(0).Text = New String(0) {}
 
                     ' For an additional provider, the organisation name holds the composed
                     ' comma-joined text, not provider.Name. provider.Name goes only into the
                     ' person name.
-                    DirectCast(xmlSerEvAssignedEntity2.representedOrganization.name(0), CDAR2Net.base.EN).Text(0) = addProviderAddress
+                    xmlSerEvAssignedEntity2.representedOrganization.name(0).Text(0) = addProviderAddress
                     xmlSerEvAssignedEntity2.representedOrganization.telecom = New CDAR2Net.base.TEL(0) {}
                     xmlSerEvAssignedEntity2.representedOrganization.telecom(0) = New CDAR2Net.base.TEL
                     xmlSerEvAssignedEntity2.representedOrganization.telecom(0) = xmlOrgTelecom
@@ -1069,11 +1061,11 @@ Partial Public Class CCDA
                     xmlSerEvAssignedEntity2.representedOrganization.addr(0) = New CDAR2Net.base.AD
                     xmlSerEvAssignedEntity2.representedOrganization.addr(0) = xmlOrgAddress
 
-                    ' performerCount runs from 1 to itemCount, which stays within the bound set by
+                    ' performerIndex runs from 1 to itemCount, which stays within the bound set by
                     ' the ReDim Preserve.
-                    doc.documentationOf(0).serviceEvent.performer(performerCount) = New CDAR2Net.POCD_MT000040Performer1
-                    doc.documentationOf(0).serviceEvent.performer(performerCount).assignedEntity = New CDAR2Net.POCD_MT000040AssignedEntity
-                    doc.documentationOf(0).serviceEvent.performer(performerCount).assignedEntity = xmlSerEvAssignedEntity2 'assignedEntity
+                    doc.documentationOf(0).serviceEvent.performer(performerIndex) = New CDAR2Net.POCD_MT000040Performer1
+                    doc.documentationOf(0).serviceEvent.performer(performerIndex).assignedEntity = New CDAR2Net.POCD_MT000040AssignedEntity
+                    doc.documentationOf(0).serviceEvent.performer(performerIndex).assignedEntity = xmlSerEvAssignedEntity2 'assignedEntity
 
                 Next
             End If
@@ -1199,8 +1191,7 @@ Partial Public Class CCDA
 
         place.name = New CDAR2Net.base.EN
         place.name.Text = New String(0) {}
-        ' VB names are case-insensitive, so PlaceName here is the placeName built above.
-        place.name.Text(0) = PlaceName
+        place.name.Text(0) = placeName
         ' Only the location name is set on the place; the address parts appear only inside the
         ' composed name text.
         encompassingEncounter.location.healthCareFacility.location = place 'location
@@ -1212,10 +1203,9 @@ Partial Public Class CCDA
         '---------------------------------------------------------
         Dim structuredBody As POCD_MT000040StructuredBody
         structuredBody = New CDAR2Net.POCD_MT000040StructuredBody
-        ' StructureBody_Size is an upper bound, so the array has StructureBody_Size + 1 slots.
-        ' This method writes indices 0 to 10 and 12 to 14 directly, so the value must be at least
-        ' 14, or those writes throw IndexOutOfRangeException.
-        structuredBody.component = New CDAR2Net.POCD_MT000040Component3(StructureBody_Size) {}
+        ' This method writes indices 0 to 10 and 12 to 14 directly, so StructuredBody_UpperBound
+        ' must be at least 14, or those writes throw IndexOutOfRangeException.
+        structuredBody.component = New CDAR2Net.POCD_MT000040Component3(StructuredBody_UpperBound) {}
         '------------------------------------------------------------------------------
         'Section - Problems
         '------------------------------------------------------------------------------
@@ -1246,8 +1236,8 @@ Partial Public Class CCDA
         'title
         '------------------------------------
         structuredBody.component(0).section.title = New CDAR2Net.base.ST
-        DirectCast(structuredBody.component(0).section.title, CDAR2Net.base.BIN).Text = New String(0) {}
-        DirectCast(structuredBody.component(0).section.title, CDAR2Net.base.BIN).Text(0) = "PROBLEMS"
+        structuredBody.component(0).section.title.Text = New String(0) {}
+        structuredBody.component(0).section.title.Text(0) = "PROBLEMS"
 
         ' component(0) already has its template, code and title when this runs. The routine gets
         ' the whole body plus the admin name and xmlAuthorAddress and xmlAuthorTelecom, which are
@@ -1284,8 +1274,8 @@ Partial Public Class CCDA
         'title
         '------------------------------------
         structuredBody.component(1).section.title = New CDAR2Net.base.ST
-        DirectCast(structuredBody.component(1).section.title, CDAR2Net.base.BIN).Text = New String(0) {}
-        DirectCast(structuredBody.component(1).section.title, CDAR2Net.base.BIN).Text(0) = "ALLERGIES, ADVERSE REACTIONS, ALERTS"
+        structuredBody.component(1).section.title.Text = New String(0) {}
+        structuredBody.component(1).section.title.Text(0) = "ALLERGIES, ADVERSE REACTIONS, ALERTS"
 
         ' Only the body is passed here, without any of the shared name, address or telecom
         ' objects.
@@ -1321,13 +1311,13 @@ Partial Public Class CCDA
         'title
         '------------------------------------
         structuredBody.component(2).section.title = New CDAR2Net.base.ST
-        DirectCast(structuredBody.component(2).section.title, CDAR2Net.base.BIN).Text = New String(0) {}
-        DirectCast(structuredBody.component(2).section.title, CDAR2Net.base.BIN).Text(0) = "MEDICATIONS"
+        structuredBody.component(2).section.title.Text = New String(0) {}
+        structuredBody.component(2).section.title.Text(0) = "MEDICATIONS"
 
 
-        ' This and the later section routines get xmlOrgName (the provider's Name), not
-        ' xmlOrgName1, which the header organisations use.
-        SummaryMedications(structuredBody, xmlAdminName, xmlOrgName, xmlOrgAddress, xmlOrgTelecom)
+        ' This and the later section routines get xmlProviderName (the provider's Name), not
+        ' xmlOrgName, which the header organisations use.
+        SummaryMedications(structuredBody, xmlAdminName, xmlProviderName, xmlOrgAddress, xmlOrgTelecom)
         '------------------------------------------------------------------------------
         'Section - Lab results
         '------------------------------------------------------------------------------
@@ -1357,10 +1347,10 @@ Partial Public Class CCDA
         'title
         '------------------------------------
         structuredBody.component(3).section.title = New CDAR2Net.base.ST
-        DirectCast(structuredBody.component(3).section.title, CDAR2Net.base.BIN).Text = New String(0) {}
+        structuredBody.component(3).section.title.Text = New String(0) {}
         ' The section's code display name and its title differ, so the visible title is "LAB
         ' RESULTS".
-        DirectCast(structuredBody.component(3).section.title, CDAR2Net.base.BIN).Text(0) = "LAB RESULTS"
+        structuredBody.component(3).section.title.Text(0) = "LAB RESULTS"
 
         SummaryTestResults(structuredBody)
 
@@ -1393,8 +1383,8 @@ Partial Public Class CCDA
         'title
         '------------------------------------
         structuredBody.component(4).section.title = New CDAR2Net.base.ST
-        DirectCast(structuredBody.component(4).section.title, CDAR2Net.base.BIN).Text = New String(0) {}
-        DirectCast(structuredBody.component(4).section.title, CDAR2Net.base.BIN).Text(0) = "SOCIAL HISTORY"
+        structuredBody.component(4).section.title.Text = New String(0) {}
+        structuredBody.component(4).section.title.Text(0) = "SOCIAL HISTORY"
 
 
         SummarySocialHistory(structuredBody)
@@ -1428,8 +1418,8 @@ Partial Public Class CCDA
         'title
         '------------------------------------
         structuredBody.component(5).section.title = New CDAR2Net.base.ST
-        DirectCast(structuredBody.component(5).section.title, CDAR2Net.base.BIN).Text = New String(0) {}
-        DirectCast(structuredBody.component(5).section.title, CDAR2Net.base.BIN).Text(0) = "VITAL SIGNS"
+        structuredBody.component(5).section.title.Text = New String(0) {}
+        structuredBody.component(5).section.title.Text(0) = "VITAL SIGNS"
 
 
         SummaryVitalSigns(structuredBody)
@@ -1463,10 +1453,10 @@ Partial Public Class CCDA
         'title
         '------------------------------------
         structuredBody.component(6).section.title = New CDAR2Net.base.ST
-        DirectCast(structuredBody.component(6).section.title, CDAR2Net.base.BIN).Text = New String(0) {}
-        DirectCast(structuredBody.component(6).section.title, CDAR2Net.base.BIN).Text(0) = "PROCEDURES"
+        structuredBody.component(6).section.title.Text = New String(0) {}
+        structuredBody.component(6).section.title.Text(0) = "PROCEDURES"
 
-        SummaryProcedures(structuredBody, xmlAdminName, xmlOrgName, xmlOrgAddress, xmlOrgTelecom)
+        SummaryProcedures(structuredBody, xmlAdminName, xmlProviderName, xmlOrgAddress, xmlOrgTelecom)
 
         '------------------------------------------------------------------------------
         'Section - Immunizations
@@ -1497,10 +1487,10 @@ Partial Public Class CCDA
         'title
         '------------------------------------
         structuredBody.component(7).section.title = New CDAR2Net.base.ST
-        DirectCast(structuredBody.component(7).section.title, CDAR2Net.base.BIN).Text = New String(0) {}
-        DirectCast(structuredBody.component(7).section.title, CDAR2Net.base.BIN).Text(0) = "IMMUNIZATIONS"
+        structuredBody.component(7).section.title.Text = New String(0) {}
+        structuredBody.component(7).section.title.Text(0) = "IMMUNIZATIONS"
 
-        SummaryImmunizations(structuredBody, xmlAdminName, xmlOrgName, xmlOrgAddress, xmlOrgTelecom)
+        SummaryImmunizations(structuredBody, xmlAdminName, xmlProviderName, xmlOrgAddress, xmlOrgTelecom)
 
         '------------------------------------------------------------------------------
         'Section - Functional and cognitive status
@@ -1531,10 +1521,10 @@ Partial Public Class CCDA
         'title
         '------------------------------------
         structuredBody.component(8).section.title = New CDAR2Net.base.ST
-        DirectCast(structuredBody.component(8).section.title, CDAR2Net.base.BIN).Text = New String(0) {}
-        DirectCast(structuredBody.component(8).section.title, CDAR2Net.base.BIN).Text(0) = "FUNCTIONAL AND COGNITIVE STATUS"
+        structuredBody.component(8).section.title.Text = New String(0) {}
+        structuredBody.component(8).section.title.Text(0) = "FUNCTIONAL AND COGNITIVE STATUS"
 
-        SummaryFunctionalCognitiveStatus(structuredBody, xmlAdminName, xmlOrgName, xmlOrgAddress, xmlOrgTelecom)
+        SummaryFunctionalCognitiveStatus(structuredBody, xmlAdminName, xmlProviderName, xmlOrgAddress, xmlOrgTelecom)
 
         '------------------------------------------------------------------------------
         'Section - Encounters
@@ -1565,13 +1555,13 @@ Partial Public Class CCDA
         'title
         '------------------------------------
         structuredBody.component(9).section.title = New CDAR2Net.base.ST
-        DirectCast(structuredBody.component(9).section.title, CDAR2Net.base.BIN).Text = New String(0) {}
+        structuredBody.component(9).section.title.Text = New String(0) {}
         ' The visible title names encounter diagnoses, while the section code is the history of
         ' encounters.
-        DirectCast(structuredBody.component(9).section.title, CDAR2Net.base.BIN).Text(0) = "ENCOUNTERS DIAGNOSIS"
+        structuredBody.component(9).section.title.Text(0) = "ENCOUNTERS DIAGNOSIS"
 
 
-        SummaryEncountersDiagnosis(structuredBody, xmlAdminName, xmlOrgName, xmlOrgAddress, xmlOrgTelecom)
+        SummaryEncountersDiagnosis(structuredBody, xmlAdminName, xmlProviderName, xmlOrgAddress, xmlOrgTelecom)
 
         '------------------------------------------------------------------------------
         'Section with Care Plan, Future Appointments, Future Test, Diagnostic Pending and Referrals
@@ -1602,17 +1592,17 @@ Partial Public Class CCDA
         'title
         '------------------------------------
         structuredBody.component(10).section.title = New CDAR2Net.base.ST
-        DirectCast(structuredBody.component(10).section.title, CDAR2Net.base.BIN).Text = New String(0) {}
-        DirectCast(structuredBody.component(10).section.title, CDAR2Net.base.BIN).Text(0) = "PLAN OF CARE"
+        structuredBody.component(10).section.title.Text = New String(0) {}
+        structuredBody.component(10).section.title.Text(0) = "PLAN OF CARE"
 
         ' component(10) is the only slot built before these five routines. Care plans, future
         ' appointments, future tests, pending diagnostic tests and referrals all run after the
         ' single plan of care header, in this order.
-        SummaryCarePlans(structuredBody, xmlAdminName, xmlOrgName, xmlOrgAddress, xmlOrgTelecom)
-        SummaryFutureAppointments(structuredBody, xmlAdminName, xmlOrgName, xmlOrgAddress, xmlOrgTelecom)
-        SummaryFutureTests(structuredBody, xmlAdminName, xmlOrgName, xmlOrgAddress, xmlOrgTelecom)
-        SummaryDiagnosticTestsPending(structuredBody, xmlAdminName, xmlOrgName, xmlOrgAddress, xmlOrgTelecom)
-        SummaryReferrals(structuredBody, xmlAdminName, xmlOrgName, xmlOrgAddress, xmlOrgTelecom)
+        SummaryCarePlans(structuredBody, xmlAdminName, xmlProviderName, xmlOrgAddress, xmlOrgTelecom)
+        SummaryFutureAppointments(structuredBody, xmlAdminName, xmlProviderName, xmlOrgAddress, xmlOrgTelecom)
+        SummaryFutureTests(structuredBody, xmlAdminName, xmlProviderName, xmlOrgAddress, xmlOrgTelecom)
+        SummaryDiagnosticTestsPending(structuredBody, xmlAdminName, xmlProviderName, xmlOrgAddress, xmlOrgTelecom)
+        SummaryReferrals(structuredBody, xmlAdminName, xmlProviderName, xmlOrgAddress, xmlOrgTelecom)
 
         '------------------------------------------------------------------------------
         'Section - Instructions
@@ -1643,17 +1633,17 @@ Partial Public Class CCDA
         'title
         '------------------------------------
         structuredBody.component(12).section.title = New CDAR2Net.base.ST
-        DirectCast(structuredBody.component(12).section.title, CDAR2Net.base.BIN).Text = New String(0) {}
-        DirectCast(structuredBody.component(12).section.title, CDAR2Net.base.BIN).Text(0) = "INSTRUCTIONS"
+        structuredBody.component(12).section.title.Text = New String(0) {}
+        structuredBody.component(12).section.title.Text(0) = "INSTRUCTIONS"
 
         ' component(12) is built before this call. component(11) is not assigned anywhere in this
         ' method.
-        SummaryInstuctions(structuredBody, xmlAdminName, xmlOrgName, xmlOrgAddress, xmlOrgTelecom)
+        SummaryInstuctions(structuredBody, xmlAdminName, xmlProviderName, xmlOrgAddress, xmlOrgTelecom)
 
 
         ' This runs right after the instructions routine. No section slot is created for it in
         ' this method.
-        SummaryRecommendedAids(structuredBody, xmlAdminName, xmlOrgName, xmlOrgAddress, xmlOrgTelecom)
+        SummaryRecommendedAids(structuredBody, xmlAdminName, xmlProviderName, xmlOrgAddress, xmlOrgTelecom)
 
         '------------------------------------------------------------------------------
         'Section - Reason for visit
@@ -1684,11 +1674,11 @@ Partial Public Class CCDA
         'title
         '------------------------------------
         structuredBody.component(13).section.title = New CDAR2Net.base.ST
-        DirectCast(structuredBody.component(13).section.title, CDAR2Net.base.BIN).Text = New String(0) {}
-        DirectCast(structuredBody.component(13).section.title, CDAR2Net.base.BIN).Text(0) = "REASON FOR VISIT"
+        structuredBody.component(13).section.title.Text = New String(0) {}
+        structuredBody.component(13).section.title.Text(0) = "REASON FOR VISIT"
 
 
-        SummaryVisitReason(structuredBody, xmlAdminName, xmlOrgName, xmlOrgAddress, xmlOrgTelecom)
+        SummaryVisitReason(structuredBody, xmlAdminName, xmlProviderName, xmlOrgAddress, xmlOrgTelecom)
 
         '------------------------------------------------------------------------------
         'Section - MEDICATIONS ADMINISTERED
@@ -1720,10 +1710,10 @@ Partial Public Class CCDA
         'title
         '------------------------------------
         structuredBody.component(14).section.title = New CDAR2Net.base.ST
-        DirectCast(structuredBody.component(14).section.title, CDAR2Net.base.BIN).Text = New String(0) {}
-        DirectCast(structuredBody.component(14).section.title, CDAR2Net.base.BIN).Text(0) = "MEDICATIONS ADMINISTERED"
+        structuredBody.component(14).section.title.Text = New String(0) {}
+        structuredBody.component(14).section.title.Text(0) = "MEDICATIONS ADMINISTERED"
 
-        SummaryAdministeredMedications(structuredBody, xmlAdminName, xmlOrgName, xmlOrgAddress, xmlOrgTelecom)
+        SummaryAdministeredMedications(structuredBody, xmlAdminName, xmlProviderName, xmlOrgAddress, xmlOrgTelecom)
 
         ' The body is attached only after every section routine has run, so doc holds the full
         ' document only once this method finishes.

@@ -12,7 +12,7 @@ Partial Public Class CCDA
   Public Event SetOptions As SetOptionsEventHandler
 
 
-  Dim StructureBody_Size As Integer
+  Dim StructuredBody_UpperBound As Integer
 
 #End Region
 
@@ -131,25 +131,25 @@ Partial Public Class CCDA
   Public Function SaveCDA(ByVal fileName As String) As Boolean
     Try
       Dim stream As MemoryStream = New MemoryStream
-      Dim xd As XmlDocument = New XmlDocument
+      Dim xmlDoc As XmlDocument = New XmlDocument
       Dim SerializerObj As XmlSerializer = New XmlSerializer(doc.GetType, "urn:hl7-org:v3")
       ' UTF-8 without a byte order mark, used for both the in-memory pass and the saved file.
-      Dim e1 = New System.Text.UTF8Encoding(False)
-      Using twr = New XmlTextWriter(stream, e1)
+      Dim utf8NoBom = New System.Text.UTF8Encoding(False)
+      Using twr = New XmlTextWriter(stream, utf8NoBom)
         SerializerObj.Serialize(twr, doc)
         ' XmlSerializer cannot write a processing instruction, so the output is reloaded as an
         ' XmlDocument to be edited.
-        xd.LoadXml(System.Text.Encoding.UTF8.GetString(stream.ToArray))
+        xmlDoc.LoadXml(System.Text.Encoding.UTF8.GetString(stream.ToArray))
         twr.Close()
       End Using
 
       ' This produces type="text/xsl" href="CDA.xsl". It goes before the root element so a viewer
       ' applies the stylesheet, and the relative href is resolved next to the saved file.
-      xd.InsertBefore(xd.CreateProcessingInstruction("xml-stylesheet", String.Format("type={0}text/xsl{1} href={2}{3}{4}", ControlChars.Quote, ControlChars.Quote, ControlChars.Quote, "CDA.xsl", ControlChars.Quote)), xd.DocumentElement)
+      xmlDoc.InsertBefore(xmlDoc.CreateProcessingInstruction("xml-stylesheet", String.Format("type={0}text/xsl{1} href={2}{3}{4}", ControlChars.Quote, ControlChars.Quote, ControlChars.Quote, "CDA.xsl", ControlChars.Quote)), xmlDoc.DocumentElement)
 
       ' False overwrites an existing file instead of appending to it.
-      Using sw = New StreamWriter(fileName, False, e1)
-        xd.Save(sw)
+      Using sw = New StreamWriter(fileName, False, utf8NoBom)
+        xmlDoc.Save(sw)
 
       End Using
       Return True
@@ -191,7 +191,7 @@ Partial Public Class CCDA
     oProviderObj = Nothing
     oAdminPersonObj = Nothing
     oEncounterObj = Nothing
-    StructureBody_Size = 14
+    StructuredBody_UpperBound = 14
     ' A fresh document is created so nothing built or loaded earlier is carried into the new
     ' output.
     doc = New POCD_MT000040ClinicalDocument

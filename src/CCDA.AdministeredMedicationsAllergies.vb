@@ -193,12 +193,10 @@ Partial Public Class CCDA
             lowEffectiveTime.inclusive = True
             oEffectiveTime.Items(0) = lowEffectiveTime
 
-            Dim highEffectiveTime As New IVXB_TS
-            ' This assigns the same object, not a copy, so low and high are one IVXB_TS instance.
-            ' The period therefore starts and ends on the same day, and any later change to high
-            ' also changes low. The instance created on the line above is discarded.
-            highEffectiveTime = lowEffectiveTime
-            oEffectiveTime.Items(1) = highEffectiveTime
+            ' The same object, not a copy, is used for low and high, so they are one IVXB_TS
+            ' instance. The period therefore starts and ends on the same day, and any later change
+            ' to high also changes low.
+            oEffectiveTime.Items(1) = lowEffectiveTime
             ReDim oEffectiveTime.ItemsElementName(1)
             ' ItemsElementName runs parallel to Items: element 0 tags Items(0) as low and element
             ' 1 tags Items(1) as high. Both arrays must keep the same length and order.
@@ -263,35 +261,35 @@ Partial Public Class CCDA
             tSubstanceAdministration.consumable.manufacturedProduct.templateId(4) = New II()
             tSubstanceAdministration.consumable.manufacturedProduct.templateId(4).root = "2.16.840.1.113883.10.20.22.4.23"
 
-            Dim manufacturedMaterial1 As New POCD_MT000040Material()
+            Dim manufacturedMaterial As New POCD_MT000040Material()
 
             ' DRAW
-            manufacturedMaterial1.code = New CE()
+            manufacturedMaterial.code = New CE()
             ' The placeholder still gets an originalText reference below. It points at cell
             ' AdministeredMed_0, which exists even when the list is empty.
             If bNoKnownMedsAdministered = True Then
-                manufacturedMaterial1.code.nullFlavor = "NI"
+                manufacturedMaterial.code.nullFlavor = "NI"
             Else
-                manufacturedMaterial1.code.code = aContent(iEntryCount, 0)
-                manufacturedMaterial1.code.codeSystem = "2.16.840.1.113883.6.88"
-                manufacturedMaterial1.code.codeSystemName = "RxNorm"
-                manufacturedMaterial1.code.displayName = aContent(iEntryCount, 2)
+                manufacturedMaterial.code.code = aContent(iEntryCount, 0)
+                manufacturedMaterial.code.codeSystem = "2.16.840.1.113883.6.88"
+                manufacturedMaterial.code.codeSystemName = "RxNorm"
+                manufacturedMaterial.code.displayName = aContent(iEntryCount, 2)
             End If
-            manufacturedMaterial1.code.originalText = New ED()
-            manufacturedMaterial1.code.originalText.reference = New TEL()
-            manufacturedMaterial1.code.originalText.reference.value = "#AdministeredMed_" + iEntryCount.ToString()
+            manufacturedMaterial.code.originalText = New ED()
+            manufacturedMaterial.code.originalText.reference = New TEL()
+            manufacturedMaterial.code.originalText.reference.value = "#AdministeredMed_" + iEntryCount.ToString()
 
             ' DRAW
-            manufacturedMaterial1.name = New EN
-            ReDim manufacturedMaterial1.name.Text(0)
+            manufacturedMaterial.name = New EN
+            ReDim manufacturedMaterial.name.Text(0)
             ' For the placeholder, the name keeps a single Nothing text slot rather than getting
             ' no Text array.
             If bNoKnownMedsAdministered = False Then
-                manufacturedMaterial1.name.Text(0) = aContent(iEntryCount, 2)
+                manufacturedMaterial.name.Text(0) = aContent(iEntryCount, 2)
             End If
 
             tSubstanceAdministration.consumable.manufacturedProduct.Item = New POCD_MT000040Material()
-            tSubstanceAdministration.consumable.manufacturedProduct.Item = manufacturedMaterial1
+            tSubstanceAdministration.consumable.manufacturedProduct.Item = manufacturedMaterial
 
 
             tSubstanceAdministration.entryRelationship = New POCD_MT000040EntryRelationship(0) {}
@@ -318,18 +316,18 @@ Partial Public Class CCDA
 
             'DRAW
             oObservation.value = New ANY(0) {}
-            Dim oMedicationStatusObservation As New CE
+            Dim oMedicationStatusValue As New CE
             If bNoKnownMedsAdministered = True Then
-                oMedicationStatusObservation.nullFlavor = "NI"
+                oMedicationStatusValue.nullFlavor = "NI"
             Else
                 ' Every real medication is coded as Active. The Status field (column 11) is never
                 ' consulted.
-                oMedicationStatusObservation.code = "55561003"
-                oMedicationStatusObservation.displayName = "Active"
-                oMedicationStatusObservation.codeSystem = "2.16.840.1.113883.6.96"
+                oMedicationStatusValue.code = "55561003"
+                oMedicationStatusValue.displayName = "Active"
+                oMedicationStatusValue.codeSystem = "2.16.840.1.113883.6.96"
             End If
             oObservation.value(0) = New CE
-            oObservation.value(0) = oMedicationStatusObservation
+            oObservation.value(0) = oMedicationStatusValue
 
             tSubstanceAdministration.entryRelationship(0).Item = New POCD_MT000040Observation()
             tSubstanceAdministration.entryRelationship(0).Item = oObservation
@@ -356,11 +354,11 @@ Partial Public Class CCDA
     Private Sub SummaryAllergies(ByRef structureBody As POCD_MT000040StructuredBody)
 
         '********Create the table columns********
-        Dim sTableHeading1 As New StrucDocTh() : ReDim sTableHeading1.Text(0) : sTableHeading1.Text(0) = "Code"
-        Dim sTableHeading2 As New StrucDocTh() : ReDim sTableHeading2.Text(0) : sTableHeading2.Text(0) = "CodeSystem"
-        Dim sTableHeading3 As New StrucDocTh() : ReDim sTableHeading3.Text(0) : sTableHeading3.Text(0) = "Allergy Substance"
-        Dim sTableHeading4 As New StrucDocTh() : ReDim sTableHeading4.Text(0) : sTableHeading4.Text(0) = "Reaction"
-        Dim sTableHeading5 As New StrucDocTh() : ReDim sTableHeading5.Text(0) : sTableHeading5.Text(0) = "Status"
+        Dim sHeadingCode As New StrucDocTh() : ReDim sHeadingCode.Text(0) : sHeadingCode.Text(0) = "Code"
+        Dim sHeadingCodeSystem As New StrucDocTh() : ReDim sHeadingCodeSystem.Text(0) : sHeadingCodeSystem.Text(0) = "CodeSystem"
+        Dim sHeadingSubstance As New StrucDocTh() : ReDim sHeadingSubstance.Text(0) : sHeadingSubstance.Text(0) = "Allergy Substance"
+        Dim sHeadingReaction As New StrucDocTh() : ReDim sHeadingReaction.Text(0) : sHeadingReaction.Text(0) = "Reaction"
+        Dim sHeadingStatus As New StrucDocTh() : ReDim sHeadingStatus.Text(0) : sHeadingStatus.Text(0) = "Status"
 
         Dim mytable As New StrucDocTable()
 
@@ -372,11 +370,11 @@ Partial Public Class CCDA
         mytable.thead.tr(0) = New StrucDocTr()
         ReDim mytable.thead.tr(0).Items(5)
 
-        mytable.thead.tr(0).Items(0) = sTableHeading1
-        mytable.thead.tr(0).Items(1) = sTableHeading2
-        mytable.thead.tr(0).Items(2) = sTableHeading3
-        mytable.thead.tr(0).Items(3) = sTableHeading4
-        mytable.thead.tr(0).Items(4) = sTableHeading5
+        mytable.thead.tr(0).Items(0) = sHeadingCode
+        mytable.thead.tr(0).Items(1) = sHeadingCodeSystem
+        mytable.thead.tr(0).Items(2) = sHeadingSubstance
+        mytable.thead.tr(0).Items(3) = sHeadingReaction
+        mytable.thead.tr(0).Items(4) = sHeadingStatus
 
         Dim cnt As Integer = 0
         If aAllergies.Count > 0 Then
@@ -387,21 +385,21 @@ Partial Public Class CCDA
         ' Columns 0–9 are MedicationCode, CodeSystem, Medication, Reaction, (unused), Status,
         ' StatusCode, ReactionCode, SeverityCode and StartDate. Column 4 is never written.
         Dim sContent(cnt, 9) As String
-        Dim medObj As New AllergyObjStruct()
+        Dim allergyObj As New AllergyObjStruct()
         Dim row As Integer = 0
         If aAllergies.Count > 0 Then
             ' Each element is converted to AllergyObjStruct as it is read, so the list must hold
             ' only that type.
-            For Each medObj In aAllergies
-                sContent(row, 0) = medObj.MedicationCode
-                sContent(row, 1) = medObj.CodeSystem
-                sContent(row, 2) = medObj.Medication
-                sContent(row, 3) = medObj.Reaction
-                sContent(row, 5) = medObj.Status
-                sContent(row, 6) = medObj.StatusCode
-                sContent(row, 7) = medObj.ReactionCode
-                sContent(row, 8) = medObj.SeverityCode
-                sContent(row, 9) = medObj.StartDate
+            For Each allergyObj In aAllergies
+                sContent(row, 0) = allergyObj.MedicationCode
+                sContent(row, 1) = allergyObj.CodeSystem
+                sContent(row, 2) = allergyObj.Medication
+                sContent(row, 3) = allergyObj.Reaction
+                sContent(row, 5) = allergyObj.Status
+                sContent(row, 6) = allergyObj.StatusCode
+                sContent(row, 7) = allergyObj.ReactionCode
+                sContent(row, 8) = allergyObj.SeverityCode
+                sContent(row, 9) = allergyObj.StartDate
 
                 row = row + 1
             Next
@@ -436,9 +434,8 @@ Partial Public Class CCDA
                 If cols = 6 Or cols = 7 Or cols = 8 Or cols = 9 Or cols = 4 Then
                     'Skip these columns by doing nothing. They are not displayed here.
                 Else
-                    ' These cell IDs are the targets of the entry references "#allergyProduct_"
-                    ' (504), "#allergyStatus_" (536) and "#allergyReaction_" (588), all keyed by
-                    ' the same row index.
+                    ' These cell IDs are the targets of the entry references "#allergyProduct_",
+                    ' "#allergyStatus_" and "#allergyReaction_", all keyed by the same row index.
                     If cols = 2 Then columns(cols).ID = "allergyProduct_" + rows.ToString()
                     If cols = 3 Then columns(cols).ID = "allergyReaction_" + rows.ToString()
                     If cols = 5 Then columns(cols).ID = "allergyStatus_" + rows.ToString()
@@ -467,7 +464,7 @@ Partial Public Class CCDA
             oAct.id = New II(0) {}
             oAct.id(0) = New II()
             ' This root is a fixed constant, so every allergy act in every document carries the
-            ' same id. The observation at 460 and the reaction at 578 follow the same pattern.
+            ' same id. The allergy observation and the reaction below follow the same pattern.
             oAct.id(0).root = "61a12a38-2016-4405-850f-243cef9802b2"
             oAct.code = New CD()
             oAct.code.nullFlavor = "NA"
@@ -493,9 +490,8 @@ Partial Public Class CCDA
             oEffectiveTime.ItemsElementName(0) = ItemsChoiceType2.low
 
             oAct.effectiveTime = New IVL_TS()
-            ' The same IVL_TS instance is shared by the act, the allergy observation (468) and the
-            ' reaction observation (592). Changing the time for one of them changes it for all
-            ' three.
+            ' The same IVL_TS instance is shared by the act, the allergy observation and the
+            ' reaction observation. Changing the time for one of them changes it for all three.
             oAct.effectiveTime = oEffectiveTime
 
             oAct.entryRelationship = New POCD_MT000040EntryRelationship(0) {}
@@ -547,31 +543,31 @@ Partial Public Class CCDA
             oObservation.participant(0).participantRole.classCode = "MANU"
             oObservation.participant(0).participantRole.Item = New POCD_MT000040PlayingEntity()
 
-            Dim Material1 As New POCD_MT000040PlayingEntity()
-            Material1.classCode = "MMAT"
-            Material1.code = New CE()
+            Dim oPlayingEntity As New POCD_MT000040PlayingEntity()
+            oPlayingEntity.classCode = "MMAT"
+            oPlayingEntity.code = New CE()
             If bNoKnownAllergies = True Then
-                Material1.code.nullFlavor = "NI"
+                oPlayingEntity.code.nullFlavor = "NI"
             Else
                 ' The substance is always labelled RxNorm. The CodeSystem value in column 1
                 ' appears only in the table.
-                Material1.code.code = sContent(iEntryCount, 0)
-                Material1.code.displayName = sContent(iEntryCount, 2)
-                Material1.code.codeSystem = "2.16.840.1.113883.6.88"
-                Material1.code.codeSystemName = "RxNorm"
+                oPlayingEntity.code.code = sContent(iEntryCount, 0)
+                oPlayingEntity.code.displayName = sContent(iEntryCount, 2)
+                oPlayingEntity.code.codeSystem = "2.16.840.1.113883.6.88"
+                oPlayingEntity.code.codeSystemName = "RxNorm"
             End If
 
-            Material1.code.originalText = New ED()
-            Material1.code.originalText.reference = New TEL()
-            Material1.code.originalText.reference.value = "#allergyProduct_" + iEntryCount.ToString()
+            oPlayingEntity.code.originalText = New ED()
+            oPlayingEntity.code.originalText.reference = New TEL()
+            oPlayingEntity.code.originalText.reference.value = "#allergyProduct_" + iEntryCount.ToString()
 
-            oObservation.participant(0).participantRole.Item = Material1
+            oObservation.participant(0).participantRole.Item = oPlayingEntity
 
             oObservation.entryRelationship = New POCD_MT000040EntryRelationship(2) {}
             oObservation.entryRelationship(0) = New POCD_MT000040EntryRelationship()
             oObservation.entryRelationship(0).typeCode = Nothing
             oObservation.entryRelationship(0).typeCode = x_ActRelationshipEntryRelationship.SUBJ
-            ' inversionInd is True on both nested relationships (status here and reaction at 564).
+            ' inversionInd is True on both nested relationships (status here and reaction below).
             ' The nested observation is the subject of, or the manifestation within, the allergy
             ' observation.
             oObservation.entryRelationship(0).inversionInd = True
@@ -661,17 +657,17 @@ Partial Public Class CCDA
 
             olayReaction.value = New ANY(0) {}
             olayReaction.value(0) = New CD()
-            Dim sAllergyReaction As New CD
+            Dim oAllergyReaction As New CD
             ' There is no placeholder branch here. The empty-list row leaves columns 3 and 7 as
             ' Nothing, which VB compares equal to "", so that row gets UNK rather than NI.
             If sContent(iEntryCount, 7) <> "" And sContent(iEntryCount, 3) <> "" Then
-                sAllergyReaction.code = sContent(iEntryCount, 7)
-                sAllergyReaction.displayName = sContent(iEntryCount, 3)
-                sAllergyReaction.codeSystem = "2.16.840.1.113883.6.96"
+                oAllergyReaction.code = sContent(iEntryCount, 7)
+                oAllergyReaction.displayName = sContent(iEntryCount, 3)
+                oAllergyReaction.codeSystem = "2.16.840.1.113883.6.96"
             Else
-                sAllergyReaction.nullFlavor = "UNK"
+                oAllergyReaction.nullFlavor = "UNK"
             End If
-            olayReaction.value(0) = sAllergyReaction
+            olayReaction.value(0) = oAllergyReaction
             oObservation.entryRelationship(1).Item = New Object
             oObservation.entryRelationship(1).Item = olayReaction
 

@@ -13,8 +13,8 @@ Partial Public Class CCDA
         ' "NI".
         Dim NKM As Boolean = False
         ' get the list of medications
-        Dim thMeds As New StrucDocTh
-        thMeds.Text = New String() {"RxNorm Code"}
+        Dim thRxNormCode As New StrucDocTh
+        thRxNormCode.Text = New String() {"RxNorm Code"}
         Dim thProd As New StrucDocTh
         thProd.Text = New String() {"Product"}
         Dim thGenericName As New StrucDocTh
@@ -38,14 +38,14 @@ Partial Public Class CCDA
         tableMed.width = "600"
         tableMed.thead = New StrucDocThead
         tableMed.thead.tr = New StrucDocTr() {New StrucDocTr}
-        tableMed.thead.tr(0).Items = New Object(9) {thMeds, thProd, thGenericName, thBrandName, thStrength, thDose, thRoute, thFrequency, thStartDate, thStatus}
-        Dim numRowsM As Integer = 0
+        tableMed.thead.tr(0).Items = New Object(9) {thRxNormCode, thProd, thGenericName, thBrandName, thStrength, thDose, thRoute, thFrequency, thStartDate, thStatus}
+        Dim lastRowM As Integer = 0
         Dim rowCountM As Integer = 0
-        ' numRowsM is the upper bound, not the count. Three medications give bound 2, so rows 0 to
+        ' lastRowM is the upper bound, not the count. Three medications give bound 2, so rows 0 to
         ' 2. An empty list still gives one row for the placeholder. The second bound of 17 gives
         ' 18 columns.
-        If aMedications.Count > 0 Then numRowsM = aMedications.Count - 1
-        Dim aMedData(numRowsM, 17) As String
+        If aMedications.Count > 0 Then lastRowM = aMedications.Count - 1
+        Dim aMedData(lastRowM, 17) As String
         If aMedications.Count > 0 Then
             ' For Each casts every ArrayList item to MedObjStruct, so any other item type throws
             ' InvalidCastException.
@@ -318,68 +318,68 @@ Partial Public Class CCDA
                 med.entryRelationship(0) = New POCD_MT000040EntryRelationship
                 med.entryRelationship(0).typeCode = Nothing
                 med.entryRelationship(0).typeCode = CDAR2.x_ActRelationshipEntryRelationship.SUBJ
-                Dim templateObs1 As New POCD_MT000040Observation
-                templateObs1.classCode = "OBS"
-                templateObs1.moodCode = Nothing
-                templateObs1.moodCode = CDAR2.x_ActMoodDocumentObservation.EVN
-                templateObs1.templateId = New II() {New II}
-                templateObs1.templateId(0).root = "2.16.840.1.113883.3.88.11.32.10"
-                templateObs1.code = New CD
-                templateObs1.code.code = "73639000"
-                templateObs1.code.codeSystem = "2.16.840.1.113883.6.96"
-                templateObs1.code.codeSystemName = "SNOMED CT"
-                templateObs1.code.displayName = "Prescription Drug"
+                Dim rxDrugObs As New POCD_MT000040Observation
+                rxDrugObs.classCode = "OBS"
+                rxDrugObs.moodCode = Nothing
+                rxDrugObs.moodCode = CDAR2.x_ActMoodDocumentObservation.EVN
+                rxDrugObs.templateId = New II() {New II}
+                rxDrugObs.templateId(0).root = "2.16.840.1.113883.3.88.11.32.10"
+                rxDrugObs.code = New CD
+                rxDrugObs.code.code = "73639000"
+                rxDrugObs.code.codeSystem = "2.16.840.1.113883.6.96"
+                rxDrugObs.code.codeSystemName = "SNOMED CT"
+                rxDrugObs.code.displayName = "Prescription Drug"
 
                 med.entryRelationship(0).Item = New CDAR2.POCD_MT000040Observation
-                med.entryRelationship(0).Item = templateObs1
+                med.entryRelationship(0).Item = rxDrugObs
 
                 med.entryRelationship(1) = New POCD_MT000040EntryRelationship
                 med.entryRelationship(1).typeCode = Nothing
                 med.entryRelationship(1).typeCode = CDAR2.x_ActRelationshipEntryRelationship.REFR
-                Dim templateObs2 As New POCD_MT000040Observation
-                templateObs2.classCode = "OBS"
-                templateObs2.moodCode = Nothing
-                templateObs2.moodCode = CDAR2.x_ActMoodDocumentObservation.EVN
-                templateObs2.templateId = New II() {New II}
-                templateObs2.templateId(0).root = "2.16.840.1.113883.10.20.1.47"
-                templateObs2.code = New CD
-                templateObs2.code.code = "55561003"
-                templateObs2.code.codeSystem = "2.16.840.1.113883.6.96"
-                templateObs2.code.codeSystemName = "SNOMED CT"
-                templateObs2.code.displayName = "Active"
+                Dim statusObs As New POCD_MT000040Observation
+                statusObs.classCode = "OBS"
+                statusObs.moodCode = Nothing
+                statusObs.moodCode = CDAR2.x_ActMoodDocumentObservation.EVN
+                statusObs.templateId = New II() {New II}
+                statusObs.templateId(0).root = "2.16.840.1.113883.10.20.1.47"
+                statusObs.code = New CD
+                statusObs.code.code = "55561003"
+                statusObs.code.codeSystem = "2.16.840.1.113883.6.96"
+                statusObs.code.codeSystemName = "SNOMED CT"
+                statusObs.code.displayName = "Active"
 
                 med.entryRelationship(1).Item = New CDAR2.POCD_MT000040Observation
-                med.entryRelationship(1).Item = templateObs2
+                med.entryRelationship(1).Item = statusObs
 
                 med.entryRelationship(2) = New POCD_MT000040EntryRelationship
                 med.entryRelationship(2).typeCode = Nothing
                 med.entryRelationship(2).typeCode = CDAR2.x_ActRelationshipEntryRelationship.REFR
-                Dim templateSup1 As New POCD_MT000040Supply
-                templateSup1.classCode = Nothing
-                templateSup1.classCode = CDAR2.ActClassSupply.SPLY
-                templateSup1.moodCode = Nothing
-                templateSup1.moodCode = CDAR2.x_DocumentSubstanceMood.EVN
-                templateSup1.templateId = New II() {New II}
-                templateSup1.templateId(0).root = "2.16.840.1.113883.3.88.11.32.11"
-                templateSup1.id = New II() {New II}
-                templateSup1.id(0).root = "d2349f15-8828-4639-b799-9b7dda285421"
+                Dim supply As New POCD_MT000040Supply
+                supply.classCode = Nothing
+                supply.classCode = CDAR2.ActClassSupply.SPLY
+                supply.moodCode = Nothing
+                supply.moodCode = CDAR2.x_DocumentSubstanceMood.EVN
+                supply.templateId = New II() {New II}
+                supply.templateId(0).root = "2.16.840.1.113883.3.88.11.32.11"
+                supply.id = New II() {New II}
+                supply.id(0).root = "d2349f15-8828-4639-b799-9b7dda285421"
 
                 med.entryRelationship(2).Item = New CDAR2.POCD_MT000040Supply
-                med.entryRelationship(2).Item = templateSup1
+                med.entryRelationship(2).Item = supply
 
 
                 ' A precondition is added only when the notes are non-blank. Inside this block NKM
                 ' is always False.
                 If Not aMedData(i, 14) Is Nothing Then
                     If aMedData(i, 14).Trim <> "" Then
-                        Dim pR3 As New POCD_MT000040Precondition
-                        pR3.templateId = New II() {New II}
-                        pR3.templateId(0).root = "2.16.840.1.113883.10.20.22.4.25"
-                        Dim c3 As New CDAR2.POCD_MT000040Criterion
-                        c3.code = New CD
-                        c3.code.code = "ASSERTION"
-                        c3.code.codeSystem = "2.16.840.1.113883.5.4"
-                        c3.value = New CD
+                        Dim notesPrecondition As New POCD_MT000040Precondition
+                        notesPrecondition.templateId = New II() {New II}
+                        notesPrecondition.templateId(0).root = "2.16.840.1.113883.10.20.22.4.25"
+                        Dim notesCriterion As New CDAR2.POCD_MT000040Criterion
+                        notesCriterion.code = New CD
+                        notesCriterion.code.code = "ASSERTION"
+                        notesCriterion.code.codeSystem = "2.16.840.1.113883.5.4"
+                        notesCriterion.value = New CD
 
                         Dim cdValue As New CD
                         If NKM Then
@@ -389,12 +389,12 @@ Partial Public Class CCDA
                             cdValue.displayName = aMedData(i, 14)
                             cdValue.codeSystem = "2.16.840.1.113883.6.96"
                         End If
-                        c3.value = cdValue
-                        pR3.criterion = New POCD_MT000040Criterion
-                        pR3.criterion = c3
+                        notesCriterion.value = cdValue
+                        notesPrecondition.criterion = New POCD_MT000040Criterion
+                        notesPrecondition.criterion = notesCriterion
                         ' Only one precondition is ever kept per entry.
                         med.precondition = New POCD_MT000040Precondition() {New POCD_MT000040Precondition}
-                        med.precondition(0) = pR3
+                        med.precondition(0) = notesPrecondition
                     End If
                 End If
             End If

@@ -9,30 +9,27 @@ Partial Public Class CCDA
 
 #Region "Private Subs - Build out Observations not currently covered by API"
     Private Sub SummaryProblems(ByRef structureBody As POCD_MT000040StructuredBody, ByRef adminPersonName As PN, ByRef adminPersonAddress As AD, ByRef adminPersonTelephone As TEL)
-        Dim bNKP As New Boolean
+        Dim bNKP As Boolean
         Dim problemItem As ProblemsObjStruct
         Dim rowIdx As Integer
-        Dim colIdx As Integer
         Dim problemsTable As StrucDocTable
-        Dim probTdSNOMEDCode, probTdDescription, probTdStartDate, probTdEndDate, probTdStatus As StrucDocTh
-        Dim problemsTbody As StrucDocTbody
-        Dim problemTr As StrucDocTr
+        Dim probThSNOMEDCode, probThDescription, probThStartDate, probThEndDate, probThStatus As StrucDocTh
         Dim problemTd As StrucDocTd() 'This will be an array of 8 that we loop over, creating a Tr and populating the Tds
-        probTdSNOMEDCode = New StrucDocTh
-        probTdSNOMEDCode.Text = New String(0) {}
-        probTdSNOMEDCode.Text(0) = "SNOMED Code"
-        probTdDescription = New StrucDocTh
-        probTdDescription.Text = New String(0) {}
-        probTdDescription.Text(0) = "Patient Problem"
-        probTdStartDate = New StrucDocTh
-        probTdStartDate.Text = New String(0) {}
-        probTdStartDate.Text(0) = "Start Date"
-        probTdEndDate = New StrucDocTh
-        probTdEndDate.Text = New String(0) {}
-        probTdEndDate.Text(0) = "End Date"
-        probTdStatus = New StrucDocTh
-        probTdStatus.Text = New String(0) {}
-        probTdStatus.Text(0) = "Status"
+        probThSNOMEDCode = New StrucDocTh
+        probThSNOMEDCode.Text = New String(0) {}
+        probThSNOMEDCode.Text(0) = "SNOMED Code"
+        probThDescription = New StrucDocTh
+        probThDescription.Text = New String(0) {}
+        probThDescription.Text(0) = "Patient Problem"
+        probThStartDate = New StrucDocTh
+        probThStartDate.Text = New String(0) {}
+        probThStartDate.Text(0) = "Start Date"
+        probThEndDate = New StrucDocTh
+        probThEndDate.Text = New String(0) {}
+        probThEndDate.Text(0) = "End Date"
+        probThStatus = New StrucDocTh
+        probThStatus.Text = New String(0) {}
+        probThStatus.Text(0) = "Status"
 
         problemsTable = New StrucDocTable
         problemsTable.border = "1"
@@ -41,24 +38,24 @@ Partial Public Class CCDA
         problemsTable.thead.tr = New StrucDocTr(0) {}
         problemsTable.thead.tr(0) = New StrucDocTr
         problemsTable.thead.tr(0).Items = New Object(4) {}
-        problemsTable.thead.tr(0).Items(0) = probTdSNOMEDCode
-        problemsTable.thead.tr(0).Items(1) = probTdDescription
-        problemsTable.thead.tr(0).Items(2) = probTdStartDate
-        problemsTable.thead.tr(0).Items(3) = probTdEndDate
-        problemsTable.thead.tr(0).Items(4) = probTdStatus
+        problemsTable.thead.tr(0).Items(0) = probThSNOMEDCode
+        problemsTable.thead.tr(0).Items(1) = probThDescription
+        problemsTable.thead.tr(0).Items(2) = probThStartDate
+        problemsTable.thead.tr(0).Items(3) = probThEndDate
+        problemsTable.thead.tr(0).Items(4) = probThStatus
 
-        Dim rowCount As Integer
-        rowCount = 0
+        Dim lastRowIdx As Integer
+        lastRowIdx = 0
         rowIdx = 0
         ' aProblems must be set before this runs. Every item must be a ProblemsObjStruct, or the
         ' For Each cast fails.
         If aProblems.Count > 0 Then
-            rowCount = aProblems.Count - 1
+            lastRowIdx = aProblems.Count - 1
         End If
         ' There is one row per problem, or a single row when the list is empty, so the table and
-        ' the entry list are never empty. With three problems rowCount is 2 and data is 3 rows by
+        ' the entry list are never empty. With three problems lastRowIdx is 2 and data is 3 rows by
         ' 8 columns.
-        Dim data(rowCount, 7) As String 'Columns 5 to 7 hold the status code, code system and code system name
+        Dim data(lastRowIdx, 7) As String 'Columns 5 to 7 hold the status code, code system and code system name
         If aProblems.Count > 0 Then
             For Each problemItem In aProblems
                 data(rowIdx, 0) = problemItem.SNOMEDCode
@@ -88,13 +85,12 @@ Partial Public Class CCDA
         ' Each data row gets its own tbody holding a single tr.
         problemsTable.tbody = New StrucDocTbody(data.GetLength(0) - 1) {}
         For row = 0 To data.GetLength(0) - 1
-            Dim keep As Integer = row
-            problemsTable.tbody(keep) = New StrucDocTbody
-            problemsTable.tbody(keep).tr = New StrucDocTr(0) {}
+            problemsTable.tbody(row) = New StrucDocTbody
+            problemsTable.tbody(row).tr = New StrucDocTr(0) {}
             problemTd = New StrucDocTd(data.GetLength(1) - 1) {}
             'Loop over the array from above and format the table
-            problemsTable.tbody(keep).tr(0) = New StrucDocTr
-            problemsTable.tbody(keep).tr(0).Items = New Object(data.GetLength(1) - 1) {}
+            problemsTable.tbody(row).tr(0) = New StrucDocTr
+            problemsTable.tbody(row).tr(0).Items = New Object(data.GetLength(1) - 1) {}
             For col = 0 To data.GetLength(1) - 1
                 problemTd(col) = New StrucDocTd
 
@@ -109,15 +105,15 @@ Partial Public Class CCDA
                     ' Problem_2.
                     If col = 1 Then
                         'This is the patient problem description
-                        problemTd(col).ID = "Problem_" & keep.ToString
+                        problemTd(col).ID = "Problem_" & row.ToString
                     End If
                     If col = 4 Then
                         'This will be the Problem Status Code Display Name
-                        problemTd(col).ID = "ProblemStatus_" & keep.ToString
+                        problemTd(col).ID = "ProblemStatus_" & row.ToString
                     End If
                     problemTd(col).Text = New String(0) {}
-                    problemTd(col).Text(0) = data(keep, col)
-                    problemsTable.tbody(keep).tr(0).Items(col) = problemTd(col)
+                    problemTd(col).Text(0) = data(row, col)
+                    problemsTable.tbody(row).tr(0).Items(col) = problemTd(col)
                 End If
             Next
         Next
@@ -341,15 +337,15 @@ Partial Public Class CCDA
                 statusCodeObs.statusCode.code = "completed"
 
                 statusCodeObs.value = New ANY(0) {}
-                Dim paCd As New CD
+                Dim statusValueCd As New CD
                 ' Every coded problem needs its status text, status code, code system and code
                 ' system name set. A Nothing in any of them stops the build here.
-                paCd.code = data(ctr, 5).ToString
-                paCd.codeSystem = data(ctr, 6).ToString
-                paCd.codeSystemName = data(ctr, 7).ToString
-                paCd.displayName = data(ctr, 4).ToString
+                statusValueCd.code = data(ctr, 5).ToString
+                statusValueCd.codeSystem = data(ctr, 6).ToString
+                statusValueCd.codeSystemName = data(ctr, 7).ToString
+                statusValueCd.displayName = data(ctr, 4).ToString
                 statusCodeObs.value(0) = New CD
-                statusCodeObs.value(0) = paCd
+                statusCodeObs.value(0) = statusValueCd
                 problemObs.entryRelationship(0).Item = New Object
                 problemObs.entryRelationship(0).Item = statusCodeObs
             End If

@@ -11,8 +11,8 @@ Partial Public Class CCDA
         'Create Text
         Dim bNullFlavor As Boolean
 
-        Dim strCaption As New StrucDocTh
-        strCaption.Text = New String(0) {"LOINC Code"}
+        Dim strLOINCCode As New StrucDocTh
+        strLOINCCode.Text = New String(0) {"LOINC Code"}
 
         Dim strTest As New StrucDocTh
         strTest.Text = New String(0) {"Test"}
@@ -32,7 +32,7 @@ Partial Public Class CCDA
         strTable.thead.tr(0) = New StrucDocTr()
         strTable.thead.tr(0).Items = New Object(4) {}
 
-        strTable.thead.tr(0).Items(0) = strCaption
+        strTable.thead.tr(0).Items(0) = strLOINCCode
         strTable.thead.tr(0).Items(1) = strTest
         strTable.thead.tr(0).Items(2) = strResult
         strTable.thead.tr(0).Items(3) = strDate
@@ -46,55 +46,55 @@ Partial Public Class CCDA
 
         ' The list is copied into a rows-by-10 grid: 0 LOINC, 1 test name, 2 unit, 3 raw value, 4
         ' display result, 5 abnormal flag, 6 date, 7-8 SNOMED, 9 normal range. There is always at
-        ' least one row, so 3 results give variable(2, 9) and an empty list gives variable(0, 9).
-        Dim variable(,) As String = New String(intCount, 9) {}
+        ' least one row, so 3 results give aLabData(2, 9) and an empty list gives aLabData(0, 9).
+        Dim aLabData(,) As String = New String(intCount, 9) {}
         If aLabResults.Count > 0 Then
 
             'add coded values to the variables
             For Each objLabStruct As LabResultObjStruct In aLabResults
-                variable(intRowCount, 0) = objLabStruct.LOINCCode
-                variable(intRowCount, 1) = objLabStruct.TestName
-                variable(intRowCount, 2) = objLabStruct.Unit
-                variable(intRowCount, 3) = objLabStruct.ResultValue
+                aLabData(intRowCount, 0) = objLabStruct.LOINCCode
+                aLabData(intRowCount, 1) = objLabStruct.TestName
+                aLabData(intRowCount, 2) = objLabStruct.Unit
+                aLabData(intRowCount, 3) = objLabStruct.ResultValue
                 If bLabResultValues Then
-                    variable(intRowCount, 4) = objLabStruct.ResultValue
-                    'add units to result value variable 4
+                    aLabData(intRowCount, 4) = objLabStruct.ResultValue
+                    'add units to result value column 4
                     If objLabStruct.Unit <> "" And objLabStruct.Unit <> "1" And objLabStruct.Unit <> "UNK" Then
-                        variable(intRowCount, 4) = variable(intRowCount, 4) + " " + objLabStruct.Unit
+                        aLabData(intRowCount, 4) = aLabData(intRowCount, 4) + " " + objLabStruct.Unit
                     End If
-                    variable(intRowCount, 5) = objLabStruct.AbnormalFlag
+                    aLabData(intRowCount, 5) = objLabStruct.AbnormalFlag
                 Else
                     ' Without result values the table shows "NA", and column 5 is left Nothing.
-                    variable(intRowCount, 4) = "NA"
+                    aLabData(intRowCount, 4) = "NA"
                 End If
 
-                variable(intRowCount, 6) = objLabStruct.TestDate
-                variable(intRowCount, 7) = objLabStruct.SNOMEDCode
-                variable(intRowCount, 8) = objLabStruct.SNOMEDDescription
-                variable(intRowCount, 9) = objLabStruct.NormalRange
+                aLabData(intRowCount, 6) = objLabStruct.TestDate
+                aLabData(intRowCount, 7) = objLabStruct.SNOMEDCode
+                aLabData(intRowCount, 8) = objLabStruct.SNOMEDDescription
+                aLabData(intRowCount, 9) = objLabStruct.NormalRange
                 intRowCount = intRowCount + 1
 
             Next
         Else
             bNullFlavor = True
-            variable(intRowCount, 0) = ""
-            variable(intRowCount, 1) = "No Known Test Results"
+            aLabData(intRowCount, 0) = ""
+            aLabData(intRowCount, 1) = "No Known Test Results"
             ' For an empty list the row reads "No Known Test Results" only when bLabTests is set;
             ' otherwise it is blank.
-            If Not bLabTests Then variable(intRowCount, 1) = ""
+            If Not bLabTests Then aLabData(intRowCount, 1) = ""
             intRowCount = intRowCount + 1
         End If
 
-        strTable.tbody = New StrucDocTbody(variable.GetLength(0) - 1) {}
-        For i As Integer = 0 To variable.GetLength(0) - 1 Step 1
+        strTable.tbody = New StrucDocTbody(aLabData.GetLength(0) - 1) {}
+        For i As Integer = 0 To aLabData.GetLength(0) - 1 Step 1
             strTable.tbody(i) = New StrucDocTbody()
             strTable.tbody(i).tr = New StrucDocTr(0) {}
 
             'Set Cell Values
-            Dim cell(variable.GetLength(1) - 1) As StrucDocTd
+            Dim cell(aLabData.GetLength(1) - 1) As StrucDocTd
             strTable.tbody(i).tr(0) = New StrucDocTr()
-            strTable.tbody(i).tr(0).Items = New Object(variable.GetLength(1) - 1) {}
-            For j As Integer = 0 To variable.GetLength(1) - 1 Step 1
+            strTable.tbody(i).tr(0).Items = New Object(aLabData.GetLength(1) - 1) {}
+            For j As Integer = 0 To aLabData.GetLength(1) - 1 Step 1
 
                 Select Case j
                     ' Only columns 0, 1, 4 and 6 become cells, matching the four header cells.
@@ -109,7 +109,7 @@ Partial Public Class CCDA
                         If j = 1 Then cell(j).ID = "ResultName_" + i.ToString()
                         If j = 2 Then cell(j).ID = "ResultUnit_" + i.ToString()
 
-                        cell(j).Text = New String(0) {variable(i, j)}
+                        cell(j).Text = New String(0) {aLabData(i, j)}
                         strTable.tbody(i).tr(0).Items(j) = cell(j)
                 End Select
 
@@ -152,9 +152,9 @@ Partial Public Class CCDA
         entryOrg.statusCode.code = "completed"
         ' There is one component per table row, so component(i) and table row i describe the same
         ' result.
-        entryOrg.component = New POCD_MT000040Component4(variable.GetLength(0) - 1) {}
+        entryOrg.component = New POCD_MT000040Component4(aLabData.GetLength(0) - 1) {}
 
-        For i As Integer = 0 To variable.GetLength(0) - 1 Step 1
+        For i As Integer = 0 To aLabData.GetLength(0) - 1 Step 1
 
             Dim obs As New POCD_MT000040Observation                                                                  ' add observation to component
             obs.classCode = "OBS"
@@ -183,9 +183,9 @@ Partial Public Class CCDA
             If bNullFlavor Then
                 obs.code.nullFlavor = "NI"
             Else
-                obs.code.code = variable(i, 0)
+                obs.code.code = aLabData(i, 0)
                 obs.code.codeSystem = "2.16.840.1.113883.6.1"
-                obs.code.displayName = variable(i, 1)
+                obs.code.displayName = aLabData(i, 1)
                 obs.code.codeSystemName = "LOINC"
             End If
 
@@ -204,10 +204,10 @@ Partial Public Class CCDA
                 ' "UNK" becomes a nullFlavor. A blank or "-" date sets neither a value nor a
                 ' nullFlavor. Any other text goes through CDate, which uses the current culture
                 ' and throws InvalidCastException if it cannot parse the text.
-                If variable(i, 6) = "UNK" Then
+                If aLabData(i, 6) = "UNK" Then
                     effectiveTimeHigh.nullFlavor = "UNK"
                 Else
-                    If variable(i, 6).Trim() <> "" And variable(i, 6).Trim() <> "-" Then effectiveTimeHigh.value = CDate(variable(i, 6)).ToString("yyyyMMdd")
+                    If aLabData(i, 6).Trim() <> "" And aLabData(i, 6).Trim() <> "-" Then effectiveTimeHigh.value = CDate(aLabData(i, 6)).ToString("yyyyMMdd")
                 End If
             End If
             effectiveTimeHigh.inclusive = True
@@ -234,9 +234,9 @@ Partial Public Class CCDA
                     ' ToString is called on columns 2 and 3, so Unit and ResultValue must not be
                     ' Nothing. If either one is blank, the value becomes UNK instead of a
                     ' half-filled quantity.
-                    If variable(i, 2).ToString() <> "" And variable(i, 3).ToString() <> "" Then
-                        pqValue.unit = variable(i, 2).ToString()
-                        pqValue.value = variable(i, 3).ToString()
+                    If aLabData(i, 2).ToString() <> "" And aLabData(i, 3).ToString() <> "" Then
+                        pqValue.unit = aLabData(i, 2).ToString()
+                        pqValue.value = aLabData(i, 3).ToString()
                     Else
                         pqValue.nullFlavor = "UNK"
                     End If
@@ -261,8 +261,8 @@ Partial Public Class CCDA
 
                 ' ToString is also called on the NormalRange column. A blank range leaves the
                 ' single text slot Nothing.
-                If variable(i, 9).ToString() <> "" Then
-                    obs.referenceRange(0).observationRange.text.Text(0) = variable(i, 9).ToString()
+                If aLabData(i, 9).ToString() <> "" Then
+                    obs.referenceRange(0).observationRange.text.Text(0) = aLabData(i, 9).ToString()
                 End If
             End If
 
@@ -285,8 +285,8 @@ Partial Public Class CCDA
 
         'Create Section 
         'Create Text
-        Dim strCaption As New StrucDocTh
-        strCaption.Text = New String(0) {"Element Description"}
+        Dim strElementDescription As New StrucDocTh
+        strElementDescription.Text = New String(0) {"Element Description"}
 
         Dim strDescription As New StrucDocTh
         strDescription.Text = New String(0) {"Description"}
@@ -312,7 +312,7 @@ Partial Public Class CCDA
         strTable.thead.tr(0) = New StrucDocTr()
         strTable.thead.tr(0).Items = New Object(6) {}
 
-        strTable.thead.tr(0).Items(0) = strCaption
+        strTable.thead.tr(0).Items(0) = strElementDescription
         strTable.thead.tr(0).Items(1) = strDescription
         strTable.thead.tr(0).Items(2) = strStartDate
         strTable.thead.tr(0).Items(3) = strEndDate
@@ -325,45 +325,45 @@ Partial Public Class CCDA
         Dim bNullFlavor As Boolean = False
         If aSocialHistory.Count > 0 Then intCount = aSocialHistory.Count - 1
 
-        Dim variable(,) As String = New String(intCount, 5) {}
+        Dim aSocialData(,) As String = New String(intCount, 5) {}
         If aSocialHistory.Count > 0 Then
 
             'add coded values to the variables
             For Each objSocialStruct As SocialHistoryObjStruct In aSocialHistory
-                variable(intRowCount, 0) = objSocialStruct.ElementDescription
-                variable(intRowCount, 1) = objSocialStruct.Description
-                variable(intRowCount, 2) = objSocialStruct.StartDate
-                variable(intRowCount, 3) = objSocialStruct.EndDate
-                variable(intRowCount, 4) = objSocialStruct.Code
-                variable(intRowCount, 5) = objSocialStruct.CodeSystem
+                aSocialData(intRowCount, 0) = objSocialStruct.ElementDescription
+                aSocialData(intRowCount, 1) = objSocialStruct.Description
+                aSocialData(intRowCount, 2) = objSocialStruct.StartDate
+                aSocialData(intRowCount, 3) = objSocialStruct.EndDate
+                aSocialData(intRowCount, 4) = objSocialStruct.Code
+                aSocialData(intRowCount, 5) = objSocialStruct.CodeSystem
                 intRowCount = intRowCount + 1
 
             Next
         Else
             bNullFlavor = True
-            variable(intRowCount, 0) = ""
-            variable(intRowCount, 1) = "No Known Social History"
+            aSocialData(intRowCount, 0) = ""
+            aSocialData(intRowCount, 1) = "No Known Social History"
             ' The placeholder text appears only when bSmokingStatus is set.
-            If Not bSmokingStatus Then variable(intRowCount, 1) = ""
+            If Not bSmokingStatus Then aSocialData(intRowCount, 1) = ""
             intRowCount = intRowCount + 1
         End If
 
-        strTable.tbody = New StrucDocTbody(variable.GetLength(0) - 1) {}
-        For i As Integer = 0 To variable.GetLength(0) - 1 Step 1
+        strTable.tbody = New StrucDocTbody(aSocialData.GetLength(0) - 1) {}
+        For i As Integer = 0 To aSocialData.GetLength(0) - 1 Step 1
             strTable.tbody(i) = New StrucDocTbody()
             strTable.tbody(i).tr = New StrucDocTr(0) {}
 
             'Set Cell Values
-            Dim cell(variable.GetLength(1) - 1) As StrucDocTd
+            Dim cell(aSocialData.GetLength(1) - 1) As StrucDocTd
             strTable.tbody(i).tr(0) = New StrucDocTr()
-            strTable.tbody(i).tr(0).Items = New Object(variable.GetLength(1) - 1) {}
+            strTable.tbody(i).tr(0).Items = New Object(aSocialData.GetLength(1) - 1) {}
             ' Unlike the other two sections, every grid column is shown in the table.
-            For j As Integer = 0 To variable.GetLength(1) - 1 Step 1
+            For j As Integer = 0 To aSocialData.GetLength(1) - 1 Step 1
 
                 cell(j) = New StrucDocTd()
                 If j = 0 Then cell(j).ID = "elementDescription_" + i.ToString()
                 If j = 1 Then cell(j).ID = "description_" + i.ToString()
-                cell(j).Text = New String(0) {variable(i, j)}
+                cell(j).Text = New String(0) {aSocialData(i, j)}
                 strTable.tbody(i).tr(0).Items(j) = cell(j)
             Next
         Next
@@ -374,31 +374,31 @@ Partial Public Class CCDA
         structureBody.component(4).section.text.Items(0) = strTable
 
         'Add Enteries
-        structureBody.component(4).section.entry = New POCD_MT000040Entry(variable.GetLength(0) - 1) {}
+        structureBody.component(4).section.entry = New POCD_MT000040Entry(aSocialData.GetLength(0) - 1) {}
 
-        For i As Integer = 0 To variable.GetLength(0) - 1 Step 1
-            Dim practicesIVLTS As New IVL_TS()
-            practicesIVLTS.Items = New QTY(0) {}
-            Dim practicesTS As New IVXB_TS
+        For i As Integer = 0 To aSocialData.GetLength(0) - 1 Step 1
+            Dim effectiveTime As New IVL_TS()
+            effectiveTime.Items = New QTY(0) {}
+            Dim effectiveTimeHigh As New IVXB_TS
             If bNullFlavor Then
-                practicesTS.nullFlavor = "NI"
+                effectiveTimeHigh.nullFlavor = "NI"
             Else
                 ' StartDate is copied as it is, with no parsing, so the caller must supply it
                 ' already in the timestamp format the document expects. "UNK" becomes a
                 ' nullFlavor, and a blank or "-" date sets nothing.
-                If variable(i, 2) = "UNK" Then
-                    practicesTS.nullFlavor = "UNK"
+                If aSocialData(i, 2) = "UNK" Then
+                    effectiveTimeHigh.nullFlavor = "UNK"
                 Else
-                    If variable(i, 2).Trim <> "" And variable(i, 2).Trim <> "-" Then
-                        practicesTS.value = variable(i, 2)
+                    If aSocialData(i, 2).Trim <> "" And aSocialData(i, 2).Trim <> "-" Then
+                        effectiveTimeHigh.value = aSocialData(i, 2)
                     End If
                 End If
             End If
-            practicesTS.inclusive = True
-            practicesIVLTS.Items(0) = practicesTS
-            practicesIVLTS.ItemsElementName = New ItemsChoiceType2(0) {}
-            practicesIVLTS.ItemsElementName(0) = New ItemsChoiceType2()
-            practicesIVLTS.ItemsElementName(0) = ItemsChoiceType2.high
+            effectiveTimeHigh.inclusive = True
+            effectiveTime.Items(0) = effectiveTimeHigh
+            effectiveTime.ItemsElementName = New ItemsChoiceType2(0) {}
+            effectiveTime.ItemsElementName(0) = New ItemsChoiceType2()
+            effectiveTime.ItemsElementName(0) = ItemsChoiceType2.high
 
             Dim obs As New POCD_MT000040Observation
             obs.classCode = "OBS"
@@ -418,30 +418,30 @@ Partial Public Class CCDA
             obs.statusCode.code = "completed"
 
             obs.effectiveTime = New IVL_TS()
-            obs.effectiveTime = practicesIVLTS
+            obs.effectiveTime = effectiveTime
 
             obs.value = New ANY(0) {}
-            Dim tsValue As New CD
+            Dim cdValue As New CD
             If bNullFlavor Then
-                tsValue.nullFlavor = "NI"
+                cdValue.nullFlavor = "NI"
             Else
                 ' A blank description falls back to the fixed "Unknown if ever smoked" code.
                 ' Otherwise the Code column is always labelled SNOMED CT, and column 5 only
                 ' appears in the table.
-                If variable(i, 1).Trim <> "" Then
-                    tsValue.displayName = variable(i, 1)
-                    tsValue.code = variable(i, 4)
-                    tsValue.codeSystemName = "SNOMED CT"
-                    tsValue.codeSystem = "2.16.840.1.113883.6.96"
+                If aSocialData(i, 1).Trim <> "" Then
+                    cdValue.displayName = aSocialData(i, 1)
+                    cdValue.code = aSocialData(i, 4)
+                    cdValue.codeSystemName = "SNOMED CT"
+                    cdValue.codeSystem = "2.16.840.1.113883.6.96"
                 Else
-                    tsValue.code = "266927001"
-                    tsValue.codeSystem = "2.16.840.1.113883.6.96"
-                    tsValue.codeSystemName = "SNOMED CT"
-                    tsValue.displayName = "Unknown if ever smoked"
+                    cdValue.code = "266927001"
+                    cdValue.codeSystem = "2.16.840.1.113883.6.96"
+                    cdValue.codeSystemName = "SNOMED CT"
+                    cdValue.displayName = "Unknown if ever smoked"
                 End If
             End If
             obs.value(0) = New CD()
-            obs.value(0) = tsValue
+            obs.value(0) = cdValue
 
             structureBody.component(4).section.entry(i) = New POCD_MT000040Entry()
             structureBody.component(4).section.entry(i).typeCode = Nothing
@@ -462,8 +462,8 @@ Partial Public Class CCDA
 
 
         Dim bNullFlavor As Boolean = False
-        Dim strCaption As New StrucDocTh
-        strCaption.Text = New String(0) {"Description"}
+        Dim strDescription As New StrucDocTh
+        strDescription.Text = New String(0) {"Description"}
 
         Dim strObservation As New StrucDocTh
         strObservation.Text = New String(0) {"Observation"}
@@ -480,7 +480,7 @@ Partial Public Class CCDA
         strTable.thead.tr(0) = New StrucDocTr()
         strTable.thead.tr(0).Items = New Object(3) {}
 
-        strTable.thead.tr(0).Items(0) = strCaption
+        strTable.thead.tr(0).Items(0) = strDescription
         strTable.thead.tr(0).Items(1) = strObservation
         strTable.thead.tr(0).Items(2) = strDate
 
@@ -491,25 +491,25 @@ Partial Public Class CCDA
         If aVitalSigns.Count > 0 Then intCount = aVitalSigns.Count - 1
         ' The grid has 7 columns: 0 description, 1 display value, 2 date, 3 raw value, 4 unit, 5
         ' code, 6 code system. Only columns 0 to 2 reach the table.
-        Dim variable(,) As String = New String(intCount, 6) {}
+        Dim aVitalData(,) As String = New String(intCount, 6) {}
 
         If aVitalSigns.Count > 0 Then
             'add coded values to the variables
             For Each objVitalSignsStruct As VitalSignsObjStruct In aVitalSigns
-                variable(intRowCount, 0) = objVitalSignsStruct.Description
+                aVitalData(intRowCount, 0) = objVitalSignsStruct.Description
                 ' Body Mass Index is shown without its unit; every other sign shows as, for
                 ' example, "72 kg". The coded value below still carries the unit.
                 If objVitalSignsStruct.Description.Contains("Body Mass Index Calculated") Then
-                    variable(intRowCount, 1) = objVitalSignsStruct.Value
+                    aVitalData(intRowCount, 1) = objVitalSignsStruct.Value
                 Else
-                    variable(intRowCount, 1) = objVitalSignsStruct.Value + " " + objVitalSignsStruct.Unit
+                    aVitalData(intRowCount, 1) = objVitalSignsStruct.Value + " " + objVitalSignsStruct.Unit
                 End If
 
-                variable(intRowCount, 2) = objVitalSignsStruct.ObervationDate
-                variable(intRowCount, 3) = objVitalSignsStruct.Value
-                variable(intRowCount, 4) = objVitalSignsStruct.Unit
-                variable(intRowCount, 5) = objVitalSignsStruct.Code
-                variable(intRowCount, 6) = objVitalSignsStruct.CodeSystem
+                aVitalData(intRowCount, 2) = objVitalSignsStruct.ObervationDate
+                aVitalData(intRowCount, 3) = objVitalSignsStruct.Value
+                aVitalData(intRowCount, 4) = objVitalSignsStruct.Unit
+                aVitalData(intRowCount, 5) = objVitalSignsStruct.Code
+                aVitalData(intRowCount, 6) = objVitalSignsStruct.CodeSystem
 
                 intRowCount = intRowCount + 1
 
@@ -518,21 +518,21 @@ Partial Public Class CCDA
             bNullFlavor = True
             ' The placeholder goes in column 0 because that column holds the description. It reads
             ' "No Known Vital Signs" only when bVitalSigns is set.
-            variable(intRowCount, 0) = "No Known Vital Signs"
-            If Not bVitalSigns Then variable(intRowCount, 0) = ""
+            aVitalData(intRowCount, 0) = "No Known Vital Signs"
+            If Not bVitalSigns Then aVitalData(intRowCount, 0) = ""
             intRowCount = intRowCount + 1
         End If
 
-        strTable.tbody = New StrucDocTbody(variable.GetLength(0) - 1) {}
-        For i As Integer = 0 To variable.GetLength(0) - 1 Step 1
+        strTable.tbody = New StrucDocTbody(aVitalData.GetLength(0) - 1) {}
+        For i As Integer = 0 To aVitalData.GetLength(0) - 1 Step 1
             strTable.tbody(i) = New StrucDocTbody()
             strTable.tbody(i).tr = New StrucDocTr(0) {}
 
             'Set Cell Values
-            Dim cell(variable.GetLength(1) - 1) As StrucDocTd
+            Dim cell(aVitalData.GetLength(1) - 1) As StrucDocTd
             strTable.tbody(i).tr(0) = New StrucDocTr()
-            strTable.tbody(i).tr(0).Items = New Object(variable.GetLength(1) - 1) {}
-            For j As Integer = 0 To variable.GetLength(1) - 1 Step 1
+            strTable.tbody(i).tr(0).Items = New Object(aVitalData.GetLength(1) - 1) {}
+            For j As Integer = 0 To aVitalData.GetLength(1) - 1 Step 1
                 cell(j) = New StrucDocTd()
                 Select Case j
                     Case 3, 4, 5, 6
@@ -541,7 +541,7 @@ Partial Public Class CCDA
                         If j = 0 Then cell(j).ID = "vitalDescription_" + i.ToString()
 
 
-                        cell(j).Text = New String(0) {variable(i, j)}
+                        cell(j).Text = New String(0) {aVitalData(i, j)}
                         strTable.tbody(i).tr(0).Items(j) = cell(j)
                 End Select
 
@@ -583,8 +583,8 @@ Partial Public Class CCDA
         ' The organizer time is when the document is built, not any of the observation dates.
         entryOrg.effectiveTime.value = Now.ToString("yyyyMMddHHmmsszzz").Replace(":", "")
 
-        entryOrg.component = New POCD_MT000040Component4(variable.GetLength(0) - 1) {}
-        For i As Integer = 0 To variable.GetLength(0) - 1 Step 1
+        entryOrg.component = New POCD_MT000040Component4(aVitalData.GetLength(0) - 1) {}
+        For i As Integer = 0 To aVitalData.GetLength(0) - 1 Step 1
             Dim observationTime As New IVL_TS()
             observationTime.Items = New QTY(0) {}
 
@@ -594,7 +594,7 @@ Partial Public Class CCDA
             Else
                 ' Here there is no "UNK" check, so the date must be blank, "-" or text CDate can
                 ' parse. Anything else throws InvalidCastException.
-                If variable(i, 2).Trim <> "" And variable(i, 2).Trim <> "-" Then effectiveTimeHigh.value = CDate(variable(i, 2)).ToString("yyyyMMdd")
+                If aVitalData(i, 2).Trim <> "" And aVitalData(i, 2).Trim <> "-" Then effectiveTimeHigh.value = CDate(aVitalData(i, 2)).ToString("yyyyMMdd")
             End If
 
             effectiveTimeHigh.inclusive = True
@@ -619,8 +619,8 @@ Partial Public Class CCDA
                 obs.code.nullFlavor = "NI"
             Else
                 ' The Code column is always labelled LOINC, and the CodeSystem column is not read.
-                obs.code.code = variable(i, 5)
-                obs.code.displayName = variable(i, 0)
+                obs.code.code = aVitalData(i, 5)
+                obs.code.displayName = aVitalData(i, 0)
                 obs.code.codeSystem = "2.16.840.1.113883.6.1"
                 obs.code.codeSystemName = "LOINC"
             End If
@@ -640,8 +640,8 @@ Partial Public Class CCDA
             If bNullFlavor Then
                 pqValue.nullFlavor = "NI"
             Else
-                pqValue.value = variable(i, 3)
-                pqValue.unit = variable(i, 4)
+                pqValue.value = aVitalData(i, 3)
+                pqValue.unit = aVitalData(i, 4)
             End If
 
             obs.value(0) = New PQ

@@ -28,35 +28,35 @@ Partial Public Class CCDA
             sTable.thead.tr(0).Items(j) = sHeader
         Next
 
-        Dim intRow As Integer = 0
+        Dim intLastRow As Integer = 0
         Dim i As Integer = 0
-        If aEncounterDiagnosis.Count > 0 Then intRow = aEncounterDiagnosis.Count - 1
+        If aEncounterDiagnosis.Count > 0 Then intLastRow = aEncounterDiagnosis.Count - 1
         ' Columns 0 to 3 are shown. Columns 4 to 6 hold the code, code system and code system name
         ' for the entry.
-        Dim Status(intRow, 6) As String
+        Dim aContent(intLastRow, 6) As String
         If aEncounterDiagnosis.Count > 0 Then
             For Each diagnosis In aEncounterDiagnosis
-                Status(i, 0) = diagnosis.Description
-                Status(i, 1) = diagnosis.Code & " (" & diagnosis.CodeSystemName & ")"
-                Status(i, 2) = diagnosis.StartDate
-                Status(i, 3) = diagnosis.Status
-                Status(i, 4) = diagnosis.Code
-                Status(i, 5) = diagnosis.CodeSystem
-                Status(i, 6) = diagnosis.CodeSystemName
+                aContent(i, 0) = diagnosis.Description
+                aContent(i, 1) = diagnosis.Code & " (" & diagnosis.CodeSystemName & ")"
+                aContent(i, 2) = diagnosis.StartDate
+                aContent(i, 3) = diagnosis.Status
+                aContent(i, 4) = diagnosis.Code
+                aContent(i, 5) = diagnosis.CodeSystem
+                aContent(i, 6) = diagnosis.CodeSystemName
                 i += 1
             Next
         Else
             unknown = True
-            Status(i, 0) = "No Known Encounter Diagnoses"
+            aContent(i, 0) = "No Known Encounter Diagnoses"
             ' As in the other sections, the row and its NI entry stay when the section is off,
             ' only the text is blank.
             If Not bEncounterDiagnosis Then
-                Status(i, 0) = ""
+                aContent(i, 0) = ""
             End If
         End If
 
-        sTable.tbody = New StrucDocTbody(Status.GetLength(0) - 1) {}
-        For i = 0 To Status.GetLength(0) - 1
+        sTable.tbody = New StrucDocTbody(aContent.GetLength(0) - 1) {}
+        For i = 0 To aContent.GetLength(0) - 1
             sTable.tbody(i) = New StrucDocTbody
             sTable.tbody(i).tr = New StrucDocTr(0) {}
             sTable.tbody(i).tr(0) = New StrucDocTr
@@ -68,7 +68,7 @@ Partial Public Class CCDA
                     sTd.ID = "encounterDiagnosis_" & i.ToString
                 End If
                 sTd.Text = New String(0) {}
-                sTd.Text(0) = Status(i, j)
+                sTd.Text(0) = aContent(i, j)
                 sTable.tbody(i).tr(0).Items(j) = sTd
             Next
         Next
@@ -77,17 +77,17 @@ Partial Public Class CCDA
         structureBody.component(9).section.text.Items = New Object(0) {}
         structureBody.component(9).section.text.Items(0) = sTable
 
-        structureBody.component(9).section.entry = New POCD_MT000040Entry(Status.GetLength(0) - 1) {}
-        For i = 0 To Status.GetLength(0) - 1
+        structureBody.component(9).section.entry = New POCD_MT000040Entry(aContent.GetLength(0) - 1) {}
+        For i = 0 To aContent.GetLength(0) - 1
             Dim effectiveTime As New IVL_TS
             effectiveTime.Items = New QTY(0) {}
             Dim low As New IVXB_TS
             If unknown Then
                 low.nullFlavor = "NI"
-            ElseIf Status(i, 2) = "UNK" Then
+            ElseIf aContent(i, 2) = "UNK" Then
                 low.nullFlavor = "UNK"
-            ElseIf Status(i, 2).Trim <> "" And Status(i, 2).Trim <> "-" Then
-                low.value = CDate(Status(i, 2)).ToString("yyyyMMdd")
+            ElseIf aContent(i, 2).Trim <> "" And aContent(i, 2).Trim <> "-" Then
+                low.value = CDate(aContent(i, 2)).ToString("yyyyMMdd")
             End If
             low.inclusive = True
             effectiveTime.Items(0) = low
@@ -140,10 +140,10 @@ Partial Public Class CCDA
             If unknown Then
                 val.nullFlavor = "NI"
             Else
-                val.code = Status(i, 4)
-                val.codeSystem = Status(i, 5)
-                val.codeSystemName = Status(i, 6)
-                val.displayName = Status(i, 0)
+                val.code = aContent(i, 4)
+                val.codeSystem = aContent(i, 5)
+                val.codeSystemName = aContent(i, 6)
+                val.displayName = aContent(i, 0)
             End If
             problemObs.value = New ANY(0) {}
             problemObs.value(0) = val
@@ -188,31 +188,31 @@ Partial Public Class CCDA
             sTable.thead.tr(0).Items(j) = sHeader
         Next
 
-        Dim intRow As Integer = 0
+        Dim intLastRow As Integer = 0
         Dim i As Integer = 0
-        If aCarePlans.Count > 0 Then intRow = aCarePlans.Count - 1
+        If aCarePlans.Count > 0 Then intLastRow = aCarePlans.Count - 1
         ' Columns 0 to 4 are shown. Column 5 holds the code for the entry.
-        Dim Status(intRow, 5) As String
+        Dim aContent(intLastRow, 5) As String
         If aCarePlans.Count > 0 Then
             For Each carePlan In aCarePlans
-                Status(i, 0) = carePlan.DescriptionType
-                Status(i, 1) = carePlan.Description
-                Status(i, 2) = carePlan.StartDate
-                Status(i, 3) = carePlan.Status
-                Status(i, 4) = carePlan.Instructions
-                Status(i, 5) = carePlan.Code
+                aContent(i, 0) = carePlan.DescriptionType
+                aContent(i, 1) = carePlan.Description
+                aContent(i, 2) = carePlan.StartDate
+                aContent(i, 3) = carePlan.Status
+                aContent(i, 4) = carePlan.Instructions
+                aContent(i, 5) = carePlan.Code
                 i += 1
             Next
         Else
             unknown = True
-            Status(i, 1) = "No Known Care Plans"
+            aContent(i, 1) = "No Known Care Plans"
             If Not bCarePlans Then
-                Status(i, 1) = ""
+                aContent(i, 1) = ""
             End If
         End If
 
-        sTable.tbody = New StrucDocTbody(Status.GetLength(0) - 1) {}
-        For i = 0 To Status.GetLength(0) - 1
+        sTable.tbody = New StrucDocTbody(aContent.GetLength(0) - 1) {}
+        For i = 0 To aContent.GetLength(0) - 1
             sTable.tbody(i) = New StrucDocTbody
             sTable.tbody(i).tr = New StrucDocTr(0) {}
             sTable.tbody(i).tr(0) = New StrucDocTr
@@ -224,7 +224,7 @@ Partial Public Class CCDA
                     sTd.ID = "carePlan_" & i.ToString
                 End If
                 sTd.Text = New String(0) {}
-                sTd.Text(0) = Status(i, j)
+                sTd.Text(0) = aContent(i, j)
                 sTable.tbody(i).tr(0).Items(j) = sTd
             Next
         Next
@@ -238,17 +238,17 @@ Partial Public Class CCDA
         structureBody.component(10).section.text.Items = New Object(0) {}
         structureBody.component(10).section.text.Items(0) = sTable
 
-        structureBody.component(10).section.entry = New POCD_MT000040Entry(Status.GetLength(0) - 1) {}
-        For i = 0 To Status.GetLength(0) - 1
+        structureBody.component(10).section.entry = New POCD_MT000040Entry(aContent.GetLength(0) - 1) {}
+        For i = 0 To aContent.GetLength(0) - 1
             Dim effectiveTime As New IVL_TS
             effectiveTime.Items = New QTY(0) {}
             Dim low As New IVXB_TS
             If unknown Then
                 low.nullFlavor = "NI"
-            ElseIf Status(i, 2) = "UNK" Then
+            ElseIf aContent(i, 2) = "UNK" Then
                 low.nullFlavor = "UNK"
-            ElseIf Status(i, 2).Trim <> "" And Status(i, 2).Trim <> "-" Then
-                low.value = CDate(Status(i, 2)).ToString("yyyyMMdd")
+            ElseIf aContent(i, 2).Trim <> "" And aContent(i, 2).Trim <> "-" Then
+                low.value = CDate(aContent(i, 2)).ToString("yyyyMMdd")
             End If
             low.inclusive = True
             effectiveTime.Items(0) = low
@@ -271,10 +271,10 @@ Partial Public Class CCDA
             Else
                 ' Care plan codes are SNOMED CT ids (Options reads snomed_ct_id and gives CodeSystem
                 ' only as the name "SNOMED CT"), so the code is always labelled SNOMED CT.
-                carePlanAct.code.code = Status(i, 5)
+                carePlanAct.code.code = aContent(i, 5)
                 carePlanAct.code.codeSystem = "2.16.840.1.113883.6.96"
                 carePlanAct.code.codeSystemName = "SNOMED CT"
-                carePlanAct.code.displayName = Status(i, 1)
+                carePlanAct.code.displayName = aContent(i, 1)
             End If
             carePlanAct.text = New ED
             carePlanAct.text.reference = New TEL

@@ -9,10 +9,6 @@ Partial Public Class CCDA
 
 #Region "Document Sections"
 
-#Region "Future Appointments First"
-
-#End Region
-
 #Region "Summary Document Sections"
 
     ''' <summary>
@@ -131,8 +127,6 @@ Partial Public Class CCDA
         table.caption.Text(0) = "Future Appointments"
 
         structureBody.component(10).section.text.Items(sectCount) = table
-
-        'TEST TIME LOOP TEXT
 
         Dim iEntCount As Integer = 0
         If Not structureBody.component(10).section.entry Is Nothing Then
@@ -332,8 +326,6 @@ Partial Public Class CCDA
 
         structureBody.component(10).section.text.Items(sectCount) = table
 
-        'TEST TIME LOOP TEXT
-
         Dim iEntCount As Integer = 0
         If Not structureBody.component(10).section.entry Is Nothing Then
             iEntCount = structureBody.component(10).section.entry.GetLength(0)
@@ -390,59 +382,59 @@ Partial Public Class CCDA
             container.entryRelationship(0).typeCode = POCD_MT000040.x_ActRelationshipEntryRelationship.RSON
 
             ''''''Create the nested observation act for the original patient-supplied data
-            Dim obs As New POCD_MT000040.POCD_MT000040Encounter
-            obs.classCode = "ENC"
-            obs.moodCode = Nothing
-            obs.moodCode = POCD_MT000040.x_DocumentEncounterMood.INT
-            ReDim obs.templateId(3)
-            obs.templateId(0) = New II()
-            obs.templateId(0).root = "2.16.840.1.113883.10.20.22.4.49"
+            Dim testEncounter As New POCD_MT000040.POCD_MT000040Encounter
+            testEncounter.classCode = "ENC"
+            testEncounter.moodCode = Nothing
+            testEncounter.moodCode = POCD_MT000040.x_DocumentEncounterMood.INT
+            ReDim testEncounter.templateId(3)
+            testEncounter.templateId(0) = New II()
+            testEncounter.templateId(0).root = "2.16.840.1.113883.10.20.22.4.49"
 
-            ReDim obs.id(0)
-            obs.id(0) = New II
-            obs.id(0).root = "1.3.6.1.4.1.22812.3.99930.3.3.4"
-            obs.id(0).extension = Now.ToString("yyyyMMddHHmmsszz") & "-FutureScheduledTests"
+            ReDim testEncounter.id(0)
+            testEncounter.id(0) = New II
+            testEncounter.id(0).root = "1.3.6.1.4.1.22812.3.99930.3.3.4"
+            testEncounter.id(0).extension = Now.ToString("yyyyMMddHHmmsszz") & "-FutureScheduledTests"
 
-            obs.code = New CD()
+            testEncounter.code = New CD()
 
             If bNoKnownFutureTest Then
-                obs.code.nullFlavor = "NI"
+                testEncounter.code.nullFlavor = "NI"
             Else
                 ' An empty code, code system or code system name is set to Nothing so that
                 ' attribute is left out of the code.
                 If Not strArray(t, 2) = "" Then
-                    obs.code.code = strArray(t, 2)
+                    testEncounter.code.code = strArray(t, 2)
                 Else
-                    obs.code.code = Nothing
+                    testEncounter.code.code = Nothing
                 End If
                 If Not strArray(t, 3) = "" Then
-                    obs.code.codeSystem = strArray(t, 3)
+                    testEncounter.code.codeSystem = strArray(t, 3)
                 Else
-                    obs.code.codeSystem = Nothing
+                    testEncounter.code.codeSystem = Nothing
                 End If
                 If Not strArray(t, 4) = "" Then
-                    obs.code.codeSystemName = strArray(t, 4)
+                    testEncounter.code.codeSystemName = strArray(t, 4)
                 Else
-                    obs.code.codeSystemName = Nothing
+                    testEncounter.code.codeSystemName = Nothing
                 End If
 
-                obs.code.displayName = strArray(t, 5)
+                testEncounter.code.displayName = strArray(t, 5)
             End If
 
-            obs.code.originalText = New ED
-            obs.code.originalText.reference = New TEL
+            testEncounter.code.originalText = New ED
+            testEncounter.code.originalText.reference = New TEL
             ' Both originalText and text point at the description cell of this same row.
-            obs.code.originalText.reference.value = "#scheduledTestDescription_" & t.ToString
+            testEncounter.code.originalText.reference.value = "#scheduledTestDescription_" & t.ToString
 
-            obs.text = New ED
-            obs.text.reference = New TEL
-            obs.text.reference.value = "#scheduledTestDescription_" & t.ToString
+            testEncounter.text = New ED
+            testEncounter.text.reference = New TEL
+            testEncounter.text.reference.value = "#scheduledTestDescription_" & t.ToString
 
-            obs.effectiveTime = New IVL_TS
-            obs.effectiveTime = dateObj
+            testEncounter.effectiveTime = New IVL_TS
+            testEncounter.effectiveTime = dateObj
 
             container.entryRelationship(0).Item = New Object
-            container.entryRelationship(0).Item = obs
+            container.entryRelationship(0).Item = testEncounter
 
             structureBody.component(10).section.entry(iEntCount) = New POCD_MT000040.POCD_MT000040Entry
             structureBody.component(10).section.entry(iEntCount).typeCode = Nothing
@@ -484,7 +476,7 @@ Partial Public Class CCDA
         table.thead.tr(0).Items(1) = thDate
 
 
-        Dim intVar2 As Integer = 0
+        Dim intRow As Integer = 0
 
         Dim bNoKnownDiagnosticTestsPending As Boolean = False
 
@@ -590,7 +582,7 @@ Partial Public Class CCDA
             ReDim Preserve .entry(iEntCount + (strArray.GetLength(0) - 1))
         End With
 
-        For intVar2 = 0 To strArray.GetLength(0) - 1
+        For intRow = 0 To strArray.GetLength(0) - 1
             'Setup the dateObj & add low value and high value to the effectiveTime.
             Dim dateObj As New IVL_TS      'Creation of date object
             ReDim dateObj.Items(0)
@@ -599,11 +591,11 @@ Partial Public Class CCDA
             If bNoKnownDiagnosticTestsPending Then
                 dateStruc.nullFlavor = "NI"
             Else
-                If strArray(intVar2, 1) = "UNK" Then
+                If strArray(intRow, 1) = "UNK" Then
                     dateStruc.nullFlavor = "UNK"
                 Else
-                    If Not strArray(intVar2, 1).Trim = "" And Not strArray(intVar2, 1).Trim = "-" Then
-                        dateStruc.value = CDate(strArray(intVar2, 1)).ToString("yyyyMMddHHmmsszzz").Replace(":", "")
+                    If Not strArray(intRow, 1).Trim = "" And Not strArray(intRow, 1).Trim = "-" Then
+                        dateStruc.value = CDate(strArray(intRow, 1)).ToString("yyyyMMddHHmmsszzz").Replace(":", "")
                     End If
                 End If
             End If
@@ -638,17 +630,17 @@ Partial Public Class CCDA
             Else
                 ' Unlike the future tests routine, empty strings are passed through here as they
                 ' are, not replaced with Nothing.
-                obs.code.code = strArray(intVar2, 2)
-                obs.code.codeSystem = strArray(intVar2, 3)
-                obs.code.displayName = strArray(intVar2, 5)
-                obs.code.codeSystemName = strArray(intVar2, 4)
+                obs.code.code = strArray(intRow, 2)
+                obs.code.codeSystem = strArray(intRow, 3)
+                obs.code.displayName = strArray(intRow, 5)
+                obs.code.codeSystemName = strArray(intRow, 4)
             End If
 
             obs.text = New ED
             obs.text.reference = New TEL
             ' This must match the "pendingTestDescription_" cell ID set for the same row index in
             ' the table loop.
-            obs.text.reference.value = "#pendingTestDescription_" & intVar2.ToString
+            obs.text.reference.value = "#pendingTestDescription_" & intRow.ToString
 
             obs.statusCode = New CS
             obs.statusCode.code = "new"

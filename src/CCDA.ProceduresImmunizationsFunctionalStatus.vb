@@ -18,13 +18,13 @@ Partial Public Class CCDA
         Dim procedure As ProcedureObjStruct
         Dim unknown As Boolean
 
-        Dim sHeader As New StrucDocTh
-        sHeader.Text = New String(0) {}
-        sHeader.Text(0) = "Description"
+        Dim sHeaderDescription As New StrucDocTh
+        sHeaderDescription.Text = New String(0) {}
+        sHeaderDescription.Text(0) = "Description"
 
-        Dim sHeader1 As New StrucDocTh
-        sHeader1.Text = New String(0) {}
-        sHeader1.Text(0) = "Date"
+        Dim sHeaderDate As New StrucDocTh
+        sHeaderDate.Text = New String(0) {}
+        sHeaderDate.Text(0) = "Date"
 
         Dim sTable As New StrucDocTable
         sTable.border = "1"
@@ -33,8 +33,8 @@ Partial Public Class CCDA
         sTable.thead.tr = New StrucDocTr(0) {}
         sTable.thead.tr(0) = New StrucDocTr
         sTable.thead.tr(0).Items = New Object(1) {}
-        sTable.thead.tr(0).Items(0) = sHeader
-        sTable.thead.tr(0).Items(1) = sHeader1
+        sTable.thead.tr(0).Items(0) = sHeaderDescription
+        sTable.thead.tr(0).Items(1) = sHeaderDate
 
 
         Dim intRow As Integer = 0
@@ -43,38 +43,38 @@ Partial Public Class CCDA
         ' Array bounds are upper indices, so this is (intRow + 1) rows by 7 columns. For
         ' example, 3 procedures give intRow = 2 and a 3 x 7 array. An empty list still gives
         ' one row, which holds the placeholder and produces exactly one entry.
-        Dim Status(intRow, 6) As String
+        Dim aContent(intRow, 6) As String
         If aProcedures.Count > 0 Then
             For Each procedure In aProcedures
-                Status(i, 0) = procedure.Description & " [" & procedure.CodeSystemName & ": " & procedure.Code & "]"
-                Status(i, 1) = procedure.StartDate
-                Status(i, 2) = procedure.Description
-                Status(i, 3) = procedure.Code
-                Status(i, 4) = procedure.CodeSystem
-                Status(i, 5) = procedure.CodeSystemName
-                Status(i, 6) = procedure.CodeSystemVersion
+                aContent(i, 0) = procedure.Description & " [" & procedure.CodeSystemName & ": " & procedure.Code & "]"
+                aContent(i, 1) = procedure.StartDate
+                aContent(i, 2) = procedure.Description
+                aContent(i, 3) = procedure.Code
+                aContent(i, 4) = procedure.CodeSystem
+                aContent(i, 5) = procedure.CodeSystemName
+                aContent(i, 6) = procedure.CodeSystemVersion
                 i += 1
             Next
         Else
             unknown = True
-            Status(i, 0) = "No Known Procedures"
+            aContent(i, 0) = "No Known Procedures"
             ' The "No Known" text is shown only when bProcedures is set. Otherwise the cell is
             ' empty, but an NI entry is still emitted for the placeholder row.
             If Not bProcedures Then
-                Status(i, 0) = ""
+                aContent(i, 0) = ""
             End If
             i += 1
         End If
 
-        sTable.tbody = New StrucDocTbody(Status.GetLength(0) - 1) {}
-        For i = 0 To Status.GetLength(0) - 1
+        sTable.tbody = New StrucDocTbody(aContent.GetLength(0) - 1) {}
+        For i = 0 To aContent.GetLength(0) - 1
             sTable.tbody(i) = New StrucDocTbody
             sTable.tbody(i).tr = New StrucDocTr(0) {}
-            Dim sTd(Status.GetLength(1) - 1) As StrucDocTd
+            Dim sTd(aContent.GetLength(1) - 1) As StrucDocTd
 
             sTable.tbody(i).tr(0) = New StrucDocTr
-            sTable.tbody(i).tr(0).Items = New Object(Status.GetLength(1) - 1) {}
-            For j As Integer = 0 To Status.GetLength(1) - 1
+            sTable.tbody(i).tr(0).Items = New Object(aContent.GetLength(1) - 1) {}
+            For j As Integer = 0 To aContent.GetLength(1) - 1
                 Select Case j
                     ' Columns 2 to 6 only carry coded values for the entries, so no cells are
                     ' made for them. Their slots in Items stay Nothing and only Description
@@ -89,7 +89,7 @@ Partial Public Class CCDA
                             sTd(j).ID = "PROCEDURES_" & i.ToString
                         End If
                         sTd(j).Text = New String(0) {}
-                        sTd(j).Text(0) = Status(i, j)
+                        sTd(j).Text(0) = aContent(i, j)
                         sTable.tbody(i).tr(0).Items(j) = sTd(j)
                 End Select
             Next
@@ -101,10 +101,10 @@ Partial Public Class CCDA
         structureBody.component(6).section.text.Items = New Object(0) {}
         structureBody.component(6).section.text.Items(0) = sTable
 
-        ' Entries are created one per Status row, so table row i and entry i describe the same
+        ' Entries are created one per aContent row, so table row i and entry i describe the same
         ' procedure.
-        structureBody.component(6).section.entry = New POCD_MT000040Entry(Status.GetLength(0) - 1) {}
-        For i = 0 To Status.GetLength(0) - 1
+        structureBody.component(6).section.entry = New POCD_MT000040Entry(aContent.GetLength(0) - 1) {}
+        For i = 0 To aContent.GetLength(0) - 1
             Dim procedureAct As New POCD_MT000040Procedure
             procedureAct.classCode = "PROC"
             procedureAct.moodCode = x_DocumentProcedureMood.EVN
@@ -126,12 +126,12 @@ Partial Public Class CCDA
                 procedureAct.code.nullFlavor = "NI"
             Else
 
-                procedureAct.code.code = Status(i, 3)
-                procedureAct.code.codeSystem = Status(i, 4)
-                procedureAct.code.codeSystemName = Status(i, 5)
-                procedureAct.code.displayName = Status(i, 2)
-                If Status(i, 6) <> "" Then
-                    procedureAct.code.codeSystemVersion = Status(i, 6)
+                procedureAct.code.code = aContent(i, 3)
+                procedureAct.code.codeSystem = aContent(i, 4)
+                procedureAct.code.codeSystemName = aContent(i, 5)
+                procedureAct.code.displayName = aContent(i, 2)
+                If aContent(i, 6) <> "" Then
+                    procedureAct.code.codeSystemVersion = aContent(i, 6)
                 End If
 
             End If
@@ -156,15 +156,15 @@ Partial Public Class CCDA
 
                 ' "UNK" gives nullFlavor UNK. Blank and "-" leave low with neither a value nor
                 ' a nullFlavor. Any other text that is not a date reaches CDate and throws.
-                If Status(i, 1) = "UNK" Then
+                If aContent(i, 1) = "UNK" Then
                     lowProc.nullFlavor = "UNK"
                 Else
 
-                    If Status(i, 1).Trim <> "" And Status(i, 1).Trim <> "-" Then
+                    If aContent(i, 1).Trim <> "" And aContent(i, 1).Trim <> "-" Then
                         ' CDate parses using the current culture. Only the day is kept, for
                         ' example a procedure at 14:30 is written as yyyyMMdd with the time
                         ' dropped.
-                        lowProc.value = CDate(Status(i, 1)).ToString("yyyyMMdd")
+                        lowProc.value = CDate(aContent(i, 1)).ToString("yyyyMMdd")
                     End If
                 End If
             End If
@@ -280,17 +280,17 @@ Partial Public Class CCDA
         Dim immunization As ImmunizationObjStruct
         Dim unknown As Boolean
 
-        Dim sHeader As New StrucDocTh
-        sHeader.Text = New String(0) {}
-        sHeader.Text(0) = "Vaccine Name"
+        Dim sHeaderVaccineName As New StrucDocTh
+        sHeaderVaccineName.Text = New String(0) {}
+        sHeaderVaccineName.Text(0) = "Vaccine Name"
 
-        Dim sHeader1 As New StrucDocTh
-        sHeader1.Text = New String(0) {}
-        sHeader1.Text(0) = "Date"
+        Dim sHeaderDate As New StrucDocTh
+        sHeaderDate.Text = New String(0) {}
+        sHeaderDate.Text(0) = "Date"
 
-        Dim sHeader2 As New StrucDocTh
-        sHeader2.Text = New String(0) {}
-        sHeader2.Text(0) = "Status"
+        Dim sHeaderStatus As New StrucDocTh
+        sHeaderStatus.Text = New String(0) {}
+        sHeaderStatus.Text(0) = "Status"
 
         Dim sTable As New StrucDocTable
         sTable.border = "1"
@@ -301,55 +301,55 @@ Partial Public Class CCDA
 
         sTable.thead.tr(0) = New StrucDocTr
         sTable.thead.tr(0).Items = New Object(2) {}
-        sTable.thead.tr(0).Items(0) = sHeader
-        sTable.thead.tr(0).Items(1) = sHeader1
-        sTable.thead.tr(0).Items(2) = sHeader2
+        sTable.thead.tr(0).Items(0) = sHeaderVaccineName
+        sTable.thead.tr(0).Items(1) = sHeaderDate
+        sTable.thead.tr(0).Items(2) = sHeaderStatus
 
         Dim intRow As Integer = 0
         Dim i As Integer = 0
         If aImmunizations.Count > 0 Then intRow = aImmunizations.Count - 1
         ' 11 columns (0 to 10). Only columns 0 to 2 are shown, and the rest feed the coded
         ' entry.
-        Dim Status(intRow, 10) As String
+        Dim aContent(intRow, 10) As String
         If aImmunizations.Count > 0 Then
             For Each immunization In aImmunizations
-                Status(i, 0) = immunization.VaccineName & " [" & immunization.CodeSystemName & ": " & immunization.Code & "]"
-                Status(i, 1) = immunization.VaccineDate
-                Status(i, 2) = immunization.VaccineStatus
+                aContent(i, 0) = immunization.VaccineName & " [" & immunization.CodeSystemName & ": " & immunization.Code & "]"
+                aContent(i, 1) = immunization.VaccineDate
+                aContent(i, 2) = immunization.VaccineStatus
 
-                Status(i, 3) = immunization.Code
-                Status(i, 4) = immunization.CodeSystem
+                aContent(i, 3) = immunization.Code
+                aContent(i, 4) = immunization.CodeSystem
 
-                Status(i, 5) = immunization.RefusalCode
-                Status(i, 6) = immunization.RefusalDescription
-                Status(i, 7) = immunization.CodeSystemName
+                aContent(i, 5) = immunization.RefusalCode
+                aContent(i, 6) = immunization.RefusalDescription
+                aContent(i, 7) = immunization.CodeSystemName
 
-                Status(i, 8) = immunization.VaccineName
+                aContent(i, 8) = immunization.VaccineName
 
 
-                Status(i, 9) = immunization.DoseValue
-                Status(i, 10) = immunization.DoseUnit
+                aContent(i, 9) = immunization.DoseValue
+                aContent(i, 10) = immunization.DoseUnit
                 i += 1
             Next
         Else
-            Status(i, 0) = "No Known Immunizations"
+            aContent(i, 0) = "No Known Immunizations"
             ' As with procedures, the "No Known" text appears only when bImmunizations is set.
             If Not bImmunizations Then
-                Status(i, 0) = ""
+                aContent(i, 0) = ""
             End If
             i += 1
             unknown = True
         End If
 
-        sTable.tbody = New StrucDocTbody(Status.GetLength(0) - 1) {}
-        For i = 0 To Status.GetLength(0) - 1
+        sTable.tbody = New StrucDocTbody(aContent.GetLength(0) - 1) {}
+        For i = 0 To aContent.GetLength(0) - 1
             sTable.tbody(i) = New StrucDocTbody
             sTable.tbody(i).tr = New StrucDocTr(0) {}
-            Dim sTd(Status.GetLength(1) - 1) As StrucDocTd
+            Dim sTd(aContent.GetLength(1) - 1) As StrucDocTd
 
             sTable.tbody(i).tr(0) = New StrucDocTr
-            sTable.tbody(i).tr(0).Items = New Object(Status.GetLength(1) - 1) {}
-            For j As Integer = 0 To Status.GetLength(1) - 1
+            sTable.tbody(i).tr(0).Items = New Object(aContent.GetLength(1) - 1) {}
+            For j As Integer = 0 To aContent.GetLength(1) - 1
                 Select Case j
                     ' Only Vaccine Name, Date and Status become cells. The other column
                     ' indexes match no case, so their Items slots stay Nothing.
@@ -360,7 +360,7 @@ Partial Public Class CCDA
                             sTd(j).ID = "immunization_" & i.ToString
                         End If
                         sTd(j).Text = New String(0) {}
-                        sTd(j).Text(0) = Status(i, j)
+                        sTd(j).Text(0) = aContent(i, j)
                         sTable.tbody(i).tr(0).Items(j) = sTd(j)
                 End Select
             Next
@@ -370,8 +370,8 @@ Partial Public Class CCDA
         structureBody.component(7).section.text.Items = New Object(0) {}
         structureBody.component(7).section.text.Items(0) = sTable
         'Immunizations
-        structureBody.component(7).section.entry = New POCD_MT000040Entry(Status.GetLength(0) - 1) {}
-        For i = 0 To Status.GetLength(0) - 1
+        structureBody.component(7).section.entry = New POCD_MT000040Entry(aContent.GetLength(0) - 1) {}
+        For i = 0 To aContent.GetLength(0) - 1
 
             Dim substanceAdmin As New POCD_MT000040SubstanceAdministration
             substanceAdmin.classCode = "SBADM"
@@ -395,7 +395,7 @@ Partial Public Class CCDA
             substanceAdmin.statusCode = New CS
             ' The status text is copied as given. For the placeholder row it is Nothing,
             ' because column 2 is never filled.
-            substanceAdmin.statusCode.code = Status(i, 2)
+            substanceAdmin.statusCode.code = aContent(i, 2)
 
             Dim effectiveTime As New IVL_TS
             effectiveTime.Items = New QTY(0) {}
@@ -406,15 +406,15 @@ Partial Public Class CCDA
 
             Else
 
-                If Status(i, 1) = "UNK" Then
+                If aContent(i, 1) = "UNK" Then
                     low.nullFlavor = "UNK"
 
                 Else
 
                     ' Blank and "-" both mean no date and leave low empty. Any other text that
                     ' is not a date makes CDate throw.
-                    If Status(i, 1).Trim <> "" And Status(i, 1).Trim <> "-" Then
-                        low.value = CDate(Status(i, 1)).ToString("yyyyMMdd")
+                    If aContent(i, 1).Trim <> "" And aContent(i, 1).Trim <> "-" Then
+                        low.value = CDate(aContent(i, 1)).ToString("yyyyMMdd")
                     End If
                 End If
             End If
@@ -438,9 +438,9 @@ Partial Public Class CCDA
 
                 ' A dose is written only when neither value nor unit is "UNK". An empty value
                 ' or unit is still copied through as an empty string.
-                If Status(i, 9) <> "UNK" And Status(i, 10) <> "UNK" Then
-                    substanceAdmin.doseQuantity.value = Status(i, 9).ToString
-                    substanceAdmin.doseQuantity.unit = Status(i, 10).ToString
+                If aContent(i, 9) <> "UNK" And aContent(i, 10) <> "UNK" Then
+                    substanceAdmin.doseQuantity.value = aContent(i, 9).ToString
+                    substanceAdmin.doseQuantity.unit = aContent(i, 10).ToString
 
                 Else
                     substanceAdmin.doseQuantity.nullFlavor = "UNK"
@@ -463,10 +463,10 @@ Partial Public Class CCDA
                 material.code.nullFlavor = "NI"
             Else
 
-                material.code.code = Status(i, 3)
-                material.code.codeSystem = Status(i, 4)
-                material.code.codeSystemName = Status(i, 7)
-                material.code.displayName = Status(i, 8)
+                material.code.code = aContent(i, 3)
+                material.code.codeSystem = aContent(i, 4)
+                material.code.codeSystemName = aContent(i, 7)
+                material.code.displayName = aContent(i, 8)
             End If
             material.code.originalText = New ED
             material.code.originalText.reference = New TEL
@@ -479,7 +479,7 @@ Partial Public Class CCDA
                 ' The reason observation is added only when both refusal code and description
                 ' hold something other than "" or a single space. Strings of two or more
                 ' spaces pass this test.
-                If (Status(i, 6) <> " ") And (Status(i, 6) <> "") And (Status(i, 5) <> " ") And (Status(i, 5) <> "") Then
+                If (aContent(i, 6) <> " ") And (aContent(i, 6) <> "") And (aContent(i, 5) <> " ") And (aContent(i, 5) <> "") Then
                     ' Only slot 0 of the three is filled, and the other two stay Nothing.
                     substanceAdmin.entryRelationship = New POCD_MT000040EntryRelationship(2) {}
                     substanceAdmin.entryRelationship(0) = New POCD_MT000040EntryRelationship
@@ -488,31 +488,31 @@ Partial Public Class CCDA
                     ' A refusal reason means the vaccine was not given.
                     substanceAdmin.negationInd = True
 
-                    Dim pObs As New POCD_MT000040Observation
-                    pObs.classCode = "OBS"
-                    pObs.moodCode = x_ActMoodDocumentObservation.EVN
-                    pObs.templateId = New II((1 - 1)) {}
-                    pObs.templateId(0) = New II
+                    Dim refusalReasonObs As New POCD_MT000040Observation
+                    refusalReasonObs.classCode = "OBS"
+                    refusalReasonObs.moodCode = x_ActMoodDocumentObservation.EVN
+                    refusalReasonObs.templateId = New II((1 - 1)) {}
+                    refusalReasonObs.templateId(0) = New II
 
-                    pObs.templateId(0).root = "2.16.840.1.113883.10.20.22.4.53"
+                    refusalReasonObs.templateId(0).root = "2.16.840.1.113883.10.20.22.4.53"
 
-                    pObs.id = New II(0) {}
-                    pObs.id(0) = New II
-                    pObs.id(0).root = "2a620155-9d11-439e-92b3-5d9815ff4dd8"
+                    refusalReasonObs.id = New II(0) {}
+                    refusalReasonObs.id(0) = New II
+                    refusalReasonObs.id(0).root = "2a620155-9d11-439e-92b3-5d9815ff4dd8"
 
-                    pObs.code = New CD
-                    pObs.code.code = Status(i, 5)
+                    refusalReasonObs.code = New CD
+                    refusalReasonObs.code.code = aContent(i, 5)
                     ' Refusal codes are always labelled with this system and name, whatever
                     ' code system the immunization itself uses.
-                    pObs.code.codeSystem = "2.16.840.1.113883.5.8"
-                    pObs.code.codeSystemName = "ActReason"
-                    pObs.code.displayName = Status(i, 6)
+                    refusalReasonObs.code.codeSystem = "2.16.840.1.113883.5.8"
+                    refusalReasonObs.code.codeSystemName = "ActReason"
+                    refusalReasonObs.code.displayName = aContent(i, 6)
 
-                    pObs.statusCode = New CS
-                    pObs.statusCode.code = "completed"
+                    refusalReasonObs.statusCode = New CS
+                    refusalReasonObs.statusCode.code = "completed"
 
                     substanceAdmin.entryRelationship(0).Item = New POCD_MT000040Observation
-                    substanceAdmin.entryRelationship(0).Item = pObs
+                    substanceAdmin.entryRelationship(0).Item = refusalReasonObs
 
                 End If
             End If
@@ -539,21 +539,21 @@ Partial Public Class CCDA
         Dim functionalCognitiveStatus As FunctionalStatusObjStruct
         Dim unknown As Boolean
 
-        Dim sHeader As New StrucDocTh
-        sHeader.Text = New String(0) {}
-        sHeader.Text(0) = "Description"
+        Dim sHeaderDescription As New StrucDocTh
+        sHeaderDescription.Text = New String(0) {}
+        sHeaderDescription.Text(0) = "Description"
 
-        Dim sHeader0 As New StrucDocTh
-        sHeader0.Text = New String(0) {}
-        sHeader0.Text(0) = "Code"
+        Dim sHeaderCode As New StrucDocTh
+        sHeaderCode.Text = New String(0) {}
+        sHeaderCode.Text(0) = "Code"
 
-        Dim sHeader1 As New StrucDocTh
-        sHeader1.Text = New String(0) {}
-        sHeader1.Text(0) = "Date"
+        Dim sHeaderDate As New StrucDocTh
+        sHeaderDate.Text = New String(0) {}
+        sHeaderDate.Text(0) = "Date"
 
-        Dim sHeader2 As New StrucDocTh
-        sHeader2.Text = New String(0) {}
-        sHeader2.Text(0) = "Status"
+        Dim sHeaderStatus As New StrucDocTh
+        sHeaderStatus.Text = New String(0) {}
+        sHeaderStatus.Text(0) = "Status"
 
         Dim sTable As New StrucDocTable
         sTable.border = "1"
@@ -563,57 +563,57 @@ Partial Public Class CCDA
         sTable.thead.tr(0) = New StrucDocTr
         ' Five header slots are allocated for four headers, so Items(4) stays Nothing.
         sTable.thead.tr(0).Items = New Object(4) {}
-        sTable.thead.tr(0).Items(0) = sHeader
-        sTable.thead.tr(0).Items(1) = sHeader0
-        sTable.thead.tr(0).Items(2) = sHeader1
-        sTable.thead.tr(0).Items(3) = sHeader2
+        sTable.thead.tr(0).Items(0) = sHeaderDescription
+        sTable.thead.tr(0).Items(1) = sHeaderCode
+        sTable.thead.tr(0).Items(2) = sHeaderDate
+        sTable.thead.tr(0).Items(3) = sHeaderStatus
 
 
         Dim intRow As Integer = 0
         Dim i As Integer = 0
         unknown = False
         If aFunctionalCognitiveStatus.Count > 0 Then intRow = aFunctionalCognitiveStatus.Count - 1
-        Dim Status(intRow, 6) As String
+        Dim aContent(intRow, 6) As String
         If aFunctionalCognitiveStatus.Count > 0 Then
             For Each functionalCognitiveStatus In aFunctionalCognitiveStatus
-                Status(i, 0) = functionalCognitiveStatus.Description
+                aContent(i, 0) = functionalCognitiveStatus.Description
                 ' Readable form of the code, for example code 12345 in system X gives "12345
                 ' (X)".
-                Status(i, 1) = functionalCognitiveStatus.Code & " (" & functionalCognitiveStatus.CodeSystem & ")"
-                Status(i, 2) = functionalCognitiveStatus.StartDate
-                Status(i, 3) = functionalCognitiveStatus.Status
+                aContent(i, 1) = functionalCognitiveStatus.Code & " (" & functionalCognitiveStatus.CodeSystem & ")"
+                aContent(i, 2) = functionalCognitiveStatus.StartDate
+                aContent(i, 3) = functionalCognitiveStatus.Status
 
-                Status(i, 4) = functionalCognitiveStatus.Code
-                Status(i, 5) = functionalCognitiveStatus.CodeSystem
+                aContent(i, 4) = functionalCognitiveStatus.Code
+                aContent(i, 5) = functionalCognitiveStatus.CodeSystem
                 ' Column 6 is the only place the cognitive flag survives into the entry loop,
                 ' where "Y" chooses the cognitive templates and code.
                 If functionalCognitiveStatus.IsCognitive Then
-                    Status(i, 6) = "Y"
+                    aContent(i, 6) = "Y"
                 Else
-                    Status(i, 6) = "N"
+                    aContent(i, 6) = "N"
                 End If
 
                 i += 1
             Next
         Else
             unknown = True
-            Status(i, 0) = "No Known Functional or Cognitive Status"
+            aContent(i, 0) = "No Known Functional or Cognitive Status"
             ' The "No Known" text is shown only when bFunctionalStatus is set. Otherwise the
             ' cell is empty, but an NI observation is still emitted.
             If Not bFunctionalStatus Then
-                Status(i, 0) = ""
+                aContent(i, 0) = ""
             End If
             i += 1
         End If
 
-        sTable.tbody = New StrucDocTbody(Status.GetLength(0) - 1) {}
-        For i = 0 To Status.GetLength(0) - 1
+        sTable.tbody = New StrucDocTbody(aContent.GetLength(0) - 1) {}
+        For i = 0 To aContent.GetLength(0) - 1
             sTable.tbody(i) = New StrucDocTbody
             sTable.tbody(i).tr = New StrucDocTr(0) {}
-            Dim sTd(Status.GetLength(1) - 1) As StrucDocTd
+            Dim sTd(aContent.GetLength(1) - 1) As StrucDocTd
             sTable.tbody(i).tr(0) = New StrucDocTr
-            sTable.tbody(i).tr(0).Items = New Object(Status.GetLength(1) - 1) {}
-            For j As Integer = 0 To Status.GetLength(1) - 1
+            sTable.tbody(i).tr(0).Items = New Object(aContent.GetLength(1) - 1) {}
+            For j As Integer = 0 To aContent.GetLength(1) - 1
                 sTd(j) = New StrucDocTd
                 ' Columns 4 to 6 are coded values only. A cell object is created for them but
                 ' never placed in the row.
@@ -626,7 +626,7 @@ Partial Public Class CCDA
                         sTd(j).ID = "functionalDescription_" & i.ToString
                     End If
                     sTd(j).Text = New String(0) {}
-                    sTd(j).Text(0) = Status(i, j)
+                    sTd(j).Text(0) = aContent(i, j)
                     sTable.tbody(i).tr(0).Items(j) = sTd(j)
                 End If
 
@@ -636,8 +636,8 @@ Partial Public Class CCDA
         structureBody.component(8).section.text = New StrucDocText
         structureBody.component(8).section.text.Items = New Object(0) {}
         structureBody.component(8).section.text.Items(0) = sTable
-        structureBody.component(8).section.entry = New POCD_MT000040Entry(Status.GetLength(0) - 1) {}
-        For i = 0 To Status.GetLength(0) - 1
+        structureBody.component(8).section.entry = New POCD_MT000040Entry(aContent.GetLength(0) - 1) {}
+        For i = 0 To aContent.GetLength(0) - 1
             Dim effectiveTime As New IVL_TS
             effectiveTime.Items = New QTY(0) {}
 
@@ -648,15 +648,15 @@ Partial Public Class CCDA
 
             Else
 
-                If Status(i, 2) = "UNK" Then
+                If aContent(i, 2) = "UNK" Then
                     low.nullFlavor = "UNK"
 
                 Else
 
-                    If Status(i, 2).Trim <> "" And Status(i, 2).Trim <> "-" Then
+                    If aContent(i, 2).Trim <> "" And aContent(i, 2).Trim <> "-" Then
                         ' Unlike the other two sections, this keeps the time and offset, giving
                         ' 19 characters, for example 14 digits followed by "+0100".
-                        low.value = CDate(Status(i, 2)).ToString("yyyyMMddHHmmsszzz").Replace(":", "")
+                        low.value = CDate(aContent(i, 2)).ToString("yyyyMMddHHmmsszzz").Replace(":", "")
                     End If
                 End If
             End If
@@ -678,7 +678,7 @@ Partial Public Class CCDA
 
             ' For the placeholder row column 6 is Nothing, so it takes the functional
             ' (non-cognitive) branch.
-            If Status(i, 6) = "Y" Then
+            If aContent(i, 6) = "Y" Then
 
                 observation.templateId(0).root = "2.16.840.1.113883.10.20.22.4.4"
 
@@ -705,7 +705,7 @@ Partial Public Class CCDA
                 observation.code.nullFlavor = "NI"
 
             Else
-                If Status(i, 6) = "Y" Then
+                If aContent(i, 6) = "Y" Then
                     observation.code.code = "373930000"
                     observation.code.displayName = "Cognitive Function Finding"
                     observation.code.codeSystem = "2.16.840.1.113883.6.96"
@@ -736,12 +736,12 @@ Partial Public Class CCDA
             If unknown = True Then
                 val.nullFlavor = "NI"
             Else
-                val.code = Status(i, 4)
+                val.code = aContent(i, 4)
                 ' The value is always labelled SNOMED CT. The item's own code system appears
                 ' only in the readable Code column.
                 val.codeSystem = "2.16.840.1.113883.6.96"
                 val.codeSystemName = "SNOMED CT"
-                val.displayName = Status(i, 0)
+                val.displayName = aContent(i, 0)
             End If
             observation.value(0) = New PQ
             observation.value(0) = val

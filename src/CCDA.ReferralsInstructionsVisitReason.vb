@@ -25,7 +25,7 @@ Partial Public Class CCDA
         Dim row As Integer = 0
         Dim col As Integer
         Dim i As Integer
-        Dim bSDT As Boolean
+        Dim bNoKnownData As Boolean
 
         'table row and column headers
         'Standard Specifiation 2.4.1 Narrative Block Banded Columns
@@ -70,7 +70,7 @@ Partial Public Class CCDA
 
         row = 0
         col = 0
-        bSDT = False
+        bNoKnownData = False
 
         If aReferrals.Count > 0 Then
 
@@ -92,9 +92,9 @@ Partial Public Class CCDA
                 col += 1
             Next
         Else
-            ' bSDT marks the placeholder row. Every coded field built below then gets null
+            ' bNoKnownData marks the placeholder row. Every coded field built below then gets null
             ' flavor NI in place of referral data.
-            bSDT = True
+            bNoKnownData = True
 
             tmpAr(col, 0) = "No Known Referrals"
 
@@ -176,7 +176,7 @@ Partial Public Class CCDA
             Dim referral_Effective_Time As New IVL_TS
             ReDim referral_Effective_Time.Items(0)
             Dim referral_Low_High As New IVXB_TS
-            If bSDT = True Then
+            If bNoKnownData = True Then
                 referral_Low_High.nullFlavor = "NI"
             Else
                 ' StartDate must not be Nothing, since Trim is called on it. Blank or "-"
@@ -231,7 +231,7 @@ Partial Public Class CCDA
             referral_AssignedEntity = New POCD_MT000040AssignedEntity
             ReDim referral_AssignedEntity.id(0)
             referral_AssignedEntity.id(0) = New II
-            If bSDT = True Then
+            If bNoKnownData = True Then
                 referral_AssignedEntity.classCode = Nothing
                 referral_AssignedEntity.id(0).root = "2.16.840.1.113883.3.3208.101.3"
             Else
@@ -239,7 +239,7 @@ Partial Public Class CCDA
             End If
             ReDim referral_AssignedEntity.addr(0)
             referral_AssignedEntity.addr(0) = New AD
-            If bSDT = True Then
+            If bNoKnownData = True Then
                 referral_AssignedEntity.addr(0).nullFlavor = "NI"
             Else
                 Dim referral_AssignedEntity_addr_0 As New AD
@@ -291,7 +291,7 @@ Partial Public Class CCDA
 
             ReDim referral_AssignedEntity.telecom(0)
             referral_AssignedEntity.telecom(0) = New TEL
-            If bSDT = True Then
+            If bNoKnownData = True Then
                 referral_AssignedEntity.telecom(0).nullFlavor = "NI"
             Else
                 Dim refPhone As New TEL
@@ -311,7 +311,7 @@ Partial Public Class CCDA
 
             ReDim referral_AssignedEntity.assignedPerson.name(0)
             referral_AssignedEntity.assignedPerson.name(0) = New PN
-            If bSDT = True Then
+            If bNoKnownData = True Then
                 referral_AssignedEntity.assignedPerson.classCode = Nothing
                 referral_AssignedEntity.assignedPerson.determinerCode = Nothing
                 referral_AssignedEntity.assignedPerson.name(0).nullFlavor = "NI"
@@ -345,7 +345,7 @@ Partial Public Class CCDA
             entry0_Referral_Status_Observation.id(0).extension = "1.3.6.1.4.1.22812.3.99930.3.4.1.3"
             entry0_Referral_Status_Observation.code = New CD
             ' Only real referral rows carry the SNOMED CT code. The placeholder gets NI.
-            If bSDT = True Then
+            If bNoKnownData = True Then
                 entry0_Referral_Status_Observation.code.nullFlavor = "NI"
             Else
                 entry0_Referral_Status_Observation.code.code = "64572001"
@@ -366,7 +366,7 @@ Partial Public Class CCDA
             Dim entry0_Referral_Status_Observation_Low_High As New IVXB_TS
             ' The placeholder row uses NI, while real rows use UNK because they have no status
             ' time. The same split applies to the value below.
-            If bSDT = True Then
+            If bNoKnownData = True Then
                 entry0_Referral_Status_Observation_Low_High.nullFlavor = "NI"
             Else
                 entry0_Referral_Status_Observation_Low_High.nullFlavor = "UNK"
@@ -379,7 +379,7 @@ Partial Public Class CCDA
             entry0_Referral_Status_Observation.effectiveTime = entry0_Referral_Status_Observation_Effective_Time
             ReDim entry0_Referral_Status_Observation.value(0)
             Dim entry0_Referral_Status_Observation_Val As New CD
-            If bSDT = True Then
+            If bNoKnownData = True Then
                 entry0_Referral_Status_Observation_Val.nullFlavor = "NI"
             Else
                 entry0_Referral_Status_Observation_Val.nullFlavor = "UNK"
@@ -423,7 +423,7 @@ Partial Public Class CCDA
         Dim row As Integer = 0
         Dim col As Integer
         Dim r As Integer
-        Dim bSDT As Boolean
+        Dim bNoKnownData As Boolean
 
         Dim trh_Description As New StrucDocTh
         ReDim trh_Description.Text(0)
@@ -460,7 +460,7 @@ Partial Public Class CCDA
 
         row = 0
         col = 0
-        bSDT = False
+        bNoKnownData = False
 
 
         If aInstructions.Count > 0 Then
@@ -474,7 +474,7 @@ Partial Public Class CCDA
             Next
         Else
 
-            bSDT = True
+            bNoKnownData = True
 
             tmpAr(col, 0) = "No Known Clinical Instructions"
 
@@ -545,7 +545,7 @@ Partial Public Class CCDA
             entry0_Instruction.code = New CD
             ' Real instructions carry the SNOMED CT instruction code. The placeholder row gets
             ' NI.
-            If bSDT = False Then
+            If bNoKnownData = False Then
 
                 entry0_Instruction.code.code = "409073007"
                 entry0_Instruction.code.codeSystem = "2.16.840.1.113883.6.96"
@@ -589,7 +589,7 @@ Partial Public Class CCDA
 
         Dim row As Integer = 0
         Dim col As Integer
-        Dim bSDT As Boolean
+        Dim bNoKnownData As Boolean
         Dim tmpAr(,) As String
 
         Dim trh_Description As New StrucDocTh
@@ -613,7 +613,7 @@ Partial Public Class CCDA
         tableX.thead.tr(0).Items(0) = trh_Description
         tableX.thead.tr(0).Items(1) = trh_Blank
 
-        Dim refObj As ReferralObjStruct
+        Dim visitReasonObj As ReferralObjStruct
 
         'table row and column data
 
@@ -625,20 +625,20 @@ Partial Public Class CCDA
 
         row = 0
         col = 0
-        bSDT = False
+        bNoKnownData = False
 
         If aVisitReasons.Count > 0 Then
             ' Visit reasons are read as ReferralObjStruct, so every element of aVisitReasons
             ' must be that type. Only Description is used.
-            For Each refObj In aVisitReasons
+            For Each visitReasonObj In aVisitReasons
 
 
-                tmpAr(col, 0) = refObj.Description
+                tmpAr(col, 0) = visitReasonObj.Description
                 col += 1
             Next
         Else
 
-            bSDT = True
+            bNoKnownData = True
 
             tmpAr(col, 0) = "No Known Visit Reasons"
 

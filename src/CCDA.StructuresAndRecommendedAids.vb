@@ -1,5 +1,5 @@
 Imports System.Data.SqlClient
-Imports melralin.solutions.patient.activities
+Imports Melralin.Solutions.chirowrite.patientactivities
 
 
 Partial Public Class CCDA
@@ -291,7 +291,7 @@ Partial Public Class CCDA
     ''' </summary>
     Private Sub SummaryRecommendedAids(ByRef structureBody As POCD_MT000040StructuredBody, ByRef adminPersonName As PN, ByRef providerName As [ON], ByRef providerAddress As AD, ByRef providerTelephone As TEL)
 
-        Dim aitem As InstructionObjStruct
+        Dim aItem As InstructionObjStruct
 
         Dim thDescription As New StrucDocTh
         thDescription.Text = New String(0) {}
@@ -312,39 +312,39 @@ Partial Public Class CCDA
 
         Dim iRow As Integer
         Dim iCol As Integer
-        Dim iRowCount As Integer = 0
-        Dim iColCount As Integer = 0
+        Dim iLastRow As Integer = 0
+        Dim iItemRow As Integer = 0
         Dim bNoKnownData As Boolean = False
 
-        ' The cell array always has at least one row. An empty collection leaves iRowCount at 0,
+        ' The cell array always has at least one row. An empty collection leaves iLastRow at 0,
         ' and that row becomes the placeholder. Three aids give aCell(2, 2): three rows of
         ' description, date and link.
         If aRecommendedAids.Count > 0 Then
-            iRowCount = aRecommendedAids.Count - 1
+            iLastRow = aRecommendedAids.Count - 1
         End If
-        Dim aCell(iRowCount, 2) As String
+        Dim aCell(iLastRow, 2) As String
 
         'Get all the recommended aids from the collection
         If aRecommendedAids.Count > 0 Then
-            ' iColCount is the row index here. Every item must be an InstructionObjStruct, or the
+            ' iItemRow is the row index here. Every item must be an InstructionObjStruct, or the
             ' loop's conversion throws.
             For Each aItem In aRecommendedAids
-                aCell(iColCount, 0) = aItem.Description
-                aCell(iColCount, 1) = aItem.StartDate
-                aCell(iColCount, 2) = aItem.ExternalLink
-                iColCount = iColCount + 1
+                aCell(iItemRow, 0) = aItem.Description
+                aCell(iItemRow, 1) = aItem.StartDate
+                aCell(iItemRow, 2) = aItem.ExternalLink
+                iItemRow = iItemRow + 1
             Next aItem
         Else
             bNoKnownData = True
             ' With no aids, this single row still produces one table row and one entry. Its date
             ' and link cells stay Nothing.
-            aCell(iColCount, 0) = "No Known Recommended Decision Aids"
+            aCell(iItemRow, 0) = "No Known Recommended Decision Aids"
             ' The placeholder text is kept only when the section is switched on. Otherwise the row
             ' is blank.
             If bRecommendedAids = False Then
-                aCell(iColCount, 0) = ""
+                aCell(iItemRow, 0) = ""
             End If
-            iColCount = iColCount + 1
+            iItemRow = iItemRow + 1
         End If
 
         ' There is one tbody per cell row, and the entry loop below uses the same row count, so
@@ -442,23 +442,23 @@ Partial Public Class CCDA
                 aAct.entryRelationship = New POCD_MT000040EntryRelationship(0) {}
                 aAct.entryRelationship(0) = New POCD_MT000040EntryRelationship
                 aAct.entryRelationship(0).typeCode = x_ActRelationshipEntryRelationship.REFR
-                Dim aAct2 As New POCD_MT000040Act
-                aAct2.classCode = x_ActClassDocumentEntryAct.ACT
-                aAct2.moodCode = x_DocumentActMood.EVN
-                aAct2.templateId = New II(0) {}
-                aAct2.templateId(0) = New II
-                aAct2.templateId(0).root = "1.3.6.1.4.1.19376.1.5.3.1.4.4"
-                aAct2.id = New II(0) {}
-                aAct2.id(0) = New II
-                aAct2.id(0).nullFlavor = "UNK"
-                aAct2.code = New CD()
-                aAct2.code.code = "NA"
-                aAct2.text = New ED
-                aAct2.text.reference = New TEL
-                aAct2.text.reference.value = "#recommendedAids_" & iRow.ToString
-                aAct2.reference = New POCD_MT000040Reference(0) {}
-                aAct2.reference(0) = New POCD_MT000040Reference
-                aAct2.reference(0).typeCode = x_ActRelationshipExternalReference.REFR
+                Dim aRefAct As New POCD_MT000040Act
+                aRefAct.classCode = x_ActClassDocumentEntryAct.ACT
+                aRefAct.moodCode = x_DocumentActMood.EVN
+                aRefAct.templateId = New II(0) {}
+                aRefAct.templateId(0) = New II
+                aRefAct.templateId(0).root = "1.3.6.1.4.1.19376.1.5.3.1.4.4"
+                aRefAct.id = New II(0) {}
+                aRefAct.id(0) = New II
+                aRefAct.id(0).nullFlavor = "UNK"
+                aRefAct.code = New CD()
+                aRefAct.code.code = "NA"
+                aRefAct.text = New ED
+                aRefAct.text.reference = New TEL
+                aRefAct.text.reference.value = "#recommendedAids_" & iRow.ToString
+                aRefAct.reference = New POCD_MT000040Reference(0) {}
+                aRefAct.reference(0) = New POCD_MT000040Reference
+                aRefAct.reference(0).typeCode = x_ActRelationshipExternalReference.REFR
                 Dim aRef As New POCD_MT000040ExternalDocument
                 aRef.classCode = "DOC"
                 aRef.moodCode = "EVN"
@@ -474,10 +474,10 @@ Partial Public Class CCDA
                 Else
                     aRef.text.reference.nullFlavor = "NI"
                 End If
-                aAct2.reference(0).Item = New POCD_MT000040ExternalDocument
-                aAct2.reference(0).Item = aRef
+                aRefAct.reference(0).Item = New POCD_MT000040ExternalDocument
+                aRefAct.reference(0).Item = aRef
                 aAct.entryRelationship(0).Item = New POCD_MT000040Observation
-                aAct.entryRelationship(0).Item = aAct2
+                aAct.entryRelationship(0).Item = aRefAct
             End If
             ' The index is offset by the entries present before this call, so those entries are
             ' not overwritten.

@@ -37,14 +37,14 @@ Public Class DataPortability
     Private Sub GetPatients()
         aPatientIds.Clear()
         Dim DataReader As SqlClient.SqlDataReader
-        Dim TempStr As String
+        Dim sSQL As String
         'Get the last ten patients when debugging, otherwise all patients
         If gSystemDebugLevel Then
-            TempStr = "SELECT TOP 10 p.patient_id from patient p  ORDER BY patient_id DESC "
+            sSQL = "SELECT TOP 10 p.patient_id from patient p  ORDER BY patient_id DESC "
         Else
-            TempStr = "SELECT p.patient_id from patient p "
+            sSQL = "SELECT p.patient_id from patient p "
         End If
-        DataReader = ExecuteReader(gDBConnection1, CommandType.Text, TempStr)
+        DataReader = ExecuteReader(gDBConnection1, CommandType.Text, sSQL)
         Do While DataReader.Read
             aPatientIds.Add(intNullToEmpty(DataReader(0)))
         Loop

@@ -70,11 +70,10 @@ Partial Public Class Options
     End Sub
     Private Sub LoadCases()
         'Get all the patients's cases
-        Dim sCaseDescription As String = ""
+        Dim sCaseTypeDescription As String = ""
         Dim sDescription As String = ""
         Dim dr As SqlDataReader
         Dim sOut As String = ""
-        Dim idx As Integer = 0
         Dim sSQL As String
         CaseId = 0
         aCaseIds.Clear()
@@ -93,22 +92,21 @@ Partial Public Class Options
 
         While dr.Read
             aCaseIds.Add(dr.Item("case_id"))
-            sCaseDescription = sNullToEmpty(dr.Item("case_desc"))
+            sCaseTypeDescription = sNullToEmpty(dr.Item("case_desc"))
             sDescription = sNullToEmpty(dr.Item("case_description"))
             aCaseProviderId.Add(intNullToEmpty(dr.Item("provider_id")))
             If sDescription <> "" Then
                 sOut = sDescription
             Else
-                sOut = sCaseDescription
+                sOut = sCaseTypeDescription
             End If
-            If dtNullToEmpty(dr.Item("max_date")) <> #12:00:00 AM# Then
+            If dtNullToEmpty(dr.Item("max_date")) <> Date.MinValue Then
                 sOut = sOut & ",  Last: " & CDate(dr.Item("max_date")).ToShortDateString
             End If
-            If dtNullToEmpty(dr.Item("visit_date")) <> #12:00:00 AM# Then
+            If dtNullToEmpty(dr.Item("visit_date")) <> Date.MinValue Then
                 sOut = sOut & ",  First: " & CDate(dr.Item("visit_date")).ToShortDateString
             End If
             cmbCases.Items.Add(sOut)
-            idx += 1
         End While
         dr.Close()
 
@@ -129,7 +127,6 @@ Partial Public Class Options
         'Populates Visit dates
 
         Dim dr As SqlDataReader
-        Dim idx As Integer = 0
         Dim sSQL As String
 
         VisitId = 0
@@ -218,14 +215,14 @@ Partial Public Class Options
         If Not My.Computer.FileSystem.FileExists(path & "\CDA.xsl") Then
             My.Computer.FileSystem.CopyFile(gApplicationExeDirectory & "templates\CDA.xsl", path & "\CDA.xsl")
         End If
-        Dim s As New Process()
-        Dim a As New ProcessStartInfo(path & filename)
-        a.UseShellExecute = True
+        Dim oProcess As New Process()
+        Dim oStartInfo As New ProcessStartInfo(path & filename)
+        oStartInfo.UseShellExecute = True
         ' Mono cannot shell-open a document, so on Unix xdg-open opens it.
-        If Environment.OSVersion.Platform = PlatformID.Unix Then a = New ProcessStartInfo("xdg-open", ControlChars.Quote & (path & filename).Replace("\", "/") & ControlChars.Quote)
-        a.WindowStyle = ProcessWindowStyle.Normal
-        s.StartInfo = a
-        s.Start()
+        If Environment.OSVersion.Platform = PlatformID.Unix Then oStartInfo = New ProcessStartInfo("xdg-open", ControlChars.Quote & (path & filename).Replace("\", "/") & ControlChars.Quote)
+        oStartInfo.WindowStyle = ProcessWindowStyle.Normal
+        oProcess.StartInfo = oStartInfo
+        oProcess.Start()
     End Sub
     Private Sub Options_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If _created Then
@@ -265,15 +262,15 @@ Partial Public Class Options
         Return AdjustedDays
     End Function
     Private Function GetRouteCode(ByVal description As String) As String
-        Dim rc As String = ""
+        Dim sRouteCode As String = ""
 
         If description.ToLower() = "by mouth" Or description.ToLower = "oral" Then
-            rc = "C38288"
+            sRouteCode = "C38288"
         ElseIf description.ToLower = "respiratory (inhalation)" Then
-            rc = "C38216"
+            sRouteCode = "C38216"
         End If
 
-        Return rc
+        Return sRouteCode
     End Function
     Private Sub GetEncounterInformation()
         encounterObj.VisitId = VisitId.ToString
@@ -513,16 +510,16 @@ Partial Public Class Options
     End Sub
     Private Sub InsertTransitionOfCare(ByVal AllPresent As Boolean)
         Dim sSQL As String = ""
-        Dim all As String = "Y"
+        Dim sAllPresent As String = "Y"
 
         If Not AllPresent Then
-            all = "N"
+            sAllPresent = "N"
         End If
         sSQL = "insert into patient_transition_of_care (patient_id, transition_id, transition_type, " & _
             "provider_id, transition_status, sent_electronic, all_info_present, transition_dt, create_dt) values "
 
         sSQL += " (" & gnCurrentPatientId.ToString & ", " & GetKey("patient_transition_of_care", "transition_id").ToString & ", " & _
-            "'Transitioned or Referred', " & ProviderId.ToString & ", 'Performed','N','" & all & "', dbo.offsetdate(" & gTimeOffset.ToString & "), " & _
+            "'Transitioned or Referred', " & ProviderId.ToString & ", 'Performed','N','" & sAllPresent & "', dbo.offsetdate(" & gTimeOffset.ToString & "), " & _
             "dbo.offsetdate(" & gTimeOffset.ToString & "))"
 
         ExecuteNonQuery(gDBConnection1, CommandType.Text, sSQL)

@@ -1,6 +1,6 @@
 Imports Melralin.Solutions.swWindowControls
-Imports Melralin.Solutions.swglobals
-Imports Melralin.Solutions.dbhelper
+Imports Melralin.Solutions.Globals.swglobals
+Imports Melralin.Solutions.swdbhelper.dbhelper
 
 Partial Public Class Options
     Inherits Melralin.Solutions.swfrmStandard.swfrmStandard

@@ -8,7 +8,7 @@ Partial Public Class Options
 
 
     ' Control for select All that will select or unselect all checkboxes on the form
-    Private Sub SwCheckBox1_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbSelectAll.CheckedChanged
+    Private Sub cbSelectAll_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbSelectAll.CheckedChanged
         If cbSelectAll.Checked Then
             cbSelectAll.Text = "Unselect All"
             For Each ctl As Control In Me.Controls
@@ -100,15 +100,15 @@ Partial Public Class Options
                 If sending = True Then
                     CreateCDAFile()
                 Else
-                    Dim boolIsSoc As Boolean
+                    Dim bSectionsValid As Boolean
                     ret = MessageBox.Show("Are you sure you would like to create a CCDA Document?", "Validation", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                     If ret = vbYes Then
 
                         ' If user does not have the necessary sections selected then the AllInfoProvided is false, otherwise it is true
 
                         If rbSummaryOfCare.Checked = True Then
-                            boolIsSoc = IsSummaryOfCareValid()
-                            If boolIsSoc = False Then
+                            bSectionsValid = IsSummaryOfCareValid()
+                            If bSectionsValid = False Then
                                 ret = MessageBox.Show("The necessary sections needed for the Summary of Care document are not all selected. Would you like to continue anyway?", "Validation", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                                 If ret = vbYes Then
                                     AllInfoProvided = False
@@ -117,8 +117,8 @@ Partial Public Class Options
                                 End If
                             End If
                         Else
-                            boolIsSoc = IsClinicalSummaryValid()
-                            If boolIsSoc = False Then
+                            bSectionsValid = IsClinicalSummaryValid()
+                            If bSectionsValid = False Then
                                 ret = MessageBox.Show("The necessary sections needed for the Clinical Summary document are not all selected. Would you like to continue anyway?", "Validation", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                                 If ret = vbYes Then
                                     ' With "withheld on purpose" ticked, continuing past missing
@@ -295,7 +295,7 @@ Partial Public Class Options
     End Sub
 
     Private Sub GetProblems()
-        Dim aProblemTit As New ArrayList
+        Dim aProblemDescriptions As New ArrayList
         Dim rdr As Data.SqlClient.SqlDataReader = Nothing
 
         Try
@@ -308,7 +308,7 @@ Partial Public Class Options
             While rdr.Read
                 ' Descriptions are de-duplicated, so a diagnosis recorded twice on the visit
                 ' appears once. Only rows that are actually added count toward the seen list.
-                If Not aProblemTit.Contains(sNullToEmpty(rdr("description"))) Then
+                If Not aProblemDescriptions.Contains(sNullToEmpty(rdr("description"))) Then
 
                     ' Ordinal 5 is snomed_ct_id and ordinal 2 is description in the SELECT above.
                     ' Reordering those columns changes which rows are skipped.
@@ -320,8 +320,7 @@ Partial Public Class Options
                     problemObj.ICD9Code = sNullToEmpty(rdr("code"))
                     ' The SNOMED id is read as a 64-bit value, so ids beyond the Int32 range keep
                     ' all their digits.
-                    Dim longint As Long = bigintNullToEmpty(rdr("snomed_ct_id"))
-                    problemObj.SNOMEDCode = longint.ToString
+                    problemObj.SNOMEDCode = bigintNullToEmpty(rdr("snomed_ct_id")).ToString
                     problemObj.Description = sNullToEmpty(rdr("description"))
                     ' A missing onset date becomes UNK rather than an empty value.
                     problemObj.StartDate = dtNullToUNK(rdr("onset_dt"))
@@ -331,7 +330,7 @@ Partial Public Class Options
                     problemObj.StatusCodeSystem = "2.16.840.1.113883.6.96"
                     problemObj.StatusCodeSystemName = "SNOMED CT"
                     aProblems.Add(problemObj)
-                    aProblemTit.Add(sNullToEmpty(rdr("description")))
+                    aProblemDescriptions.Add(sNullToEmpty(rdr("description")))
                 End If
 
 SkipNext:
@@ -358,8 +357,8 @@ SkipNext:
     Private Sub GetAdministeredMedications()
         Dim rdr As Data.SqlClient.SqlDataReader = Nothing
         Dim strSQL As String
-        Dim bAnyValue As Boolean
-        Dim bAnyUnit As Boolean
+        Dim bStrengthFlag As Boolean
+        Dim bDoseFlag As Boolean
 
         Try
             strSQL = "SELECT pma.medication, pma.dose, pma.route, pma.frequency, pma.form, pma.rxnorm_id, pma.generic_name, pma.effective_dt, pma.closed_dt, pma.status, pma.strength_value, pma.strength_unit, pma.dose_unit, pma.quantity, pma.quantity_unit, pma.ndc_code, pma.patient_notes " & _
@@ -387,8 +386,8 @@ SkipNext:
                 Dim Medication As New CCDA.MedObjStruct
                 ' Both flags are cleared for every row, so one row's missing part does not mark
                 ' the next row as unknown.
-                bAnyUnit = False
-                bAnyValue = False
+                bDoseFlag = False
+                bStrengthFlag = False
                 Medication.Rxcui = sNullToEmpty(rdr("rxnorm_id"))
                 Medication.Product = "Medication"
                 Medication.GenericName = sNullToEmpty(rdr("generic_name"))
@@ -398,18 +397,18 @@ SkipNext:
                     Medication.StrengthValue = sNullToEmpty(rdr("strength_value"))
                 Else
                     Medication.StrengthValue = "UNK"
-                    bAnyValue = True
+                    bStrengthFlag = True
                 End If
                 If sNullToEmpty(rdr("strength_unit")) <> "" Then
                     Medication.StrengthUnit = sNullToEmpty(rdr("strength_unit"))
                 Else
                     Medication.StrengthUnit = "UNK"
-                    bAnyValue = True
+                    bStrengthFlag = True
                 End If
                 ' The combined strength is given only when both parts exist. For example, 500 and
                 ' mg give "500 mg". If the unit is missing, the value stays "500", the unit
                 ' becomes "UNK" and Strength becomes "UNK".
-                If bAnyValue Then
+                If bStrengthFlag Then
                     Medication.Strength = "UNK"
                 Else
                     Medication.Strength = sNullToEmpty(rdr("strength_value")) + " " + sNullToEmpty(rdr("strength_unit"))
@@ -418,17 +417,17 @@ SkipNext:
                     Medication.Quantity = sNullToEmpty(rdr("dose"))
                 Else
                     Medication.Quantity = "UNK"
-                    bAnyUnit = True
+                    bDoseFlag = True
                 End If
                 If sNullToEmpty(rdr("dose_unit")) <> "" Then
                     Medication.QuantityUnit = sNullToEmpty(rdr("dose_unit"))
                 Else
                     Medication.QuantityUnit = "UNK"
-                    bAnyUnit = True
+                    bDoseFlag = True
                 End If
                 ' Dose follows the same rule as strength. A dose of 2 with unit "tablet" gives "2
                 ' tablet"; if either part is missing, Dose is "UNK".
-                If bAnyUnit Then
+                If bDoseFlag Then
                     Medication.Dose = "UNK"
                 Else
                     Medication.Dose = Medication.Quantity + " " + Medication.QuantityUnit

@@ -233,12 +233,12 @@ Partial Public Class Options
                 labResultObj.ResultValue = sNullToEmpty(dr("obs_result"))
                 labResultObj.AbnormalFlag = sNullToEmpty(dr("abnormal_flags"))
                 If Not dr.IsDBNull(5) Then
-                    Dim dtTmp As Date
+                    Dim dtObsDate As Date
                     ' Only the first 10 characters of the text form of obs_dt are parsed as a
                     ' Date. Substring throws on shorter text, and the Catch then drops every
                     ' remaining observation.
-                    dtTmp = sNullToEmpty(dr("obs_dt")).Substring(0, 10)
-                    labResultObj.TestDate = dtTmp.ToShortDateString
+                    dtObsDate = sNullToEmpty(dr("obs_dt")).Substring(0, 10)
+                    labResultObj.TestDate = dtObsDate.ToShortDateString
                 Else
                     labResultObj.TestDate = "UNK"
                 End If
@@ -288,8 +288,7 @@ Partial Public Class Options
                     socialHistoryObj.EndDate = "UNK"
                 End If
                 ' The bigint code is stored as its decimal text.
-                Dim lcode As Long = bigintNullToEmpty(dr("snomed_ct_id"))
-                socialHistoryObj.Code = lcode.ToString
+                socialHistoryObj.Code = bigintNullToEmpty(dr("snomed_ct_id")).ToString
                 socialHistoryObj.CodeSystem = "SNOMED CT"
                 aSocialHistory.Add(socialHistoryObj)
             Loop

@@ -176,7 +176,7 @@ Partial Public Class Options
             sReader = dbHelper.ExecuteReader(swGlobals.gDBConnection1, CommandType.Text, sSQL, _
                 New SqlParameter("@FromDt", If(sFromDt, "")))
             While sReader.Read
-                Dim TelecomString As String = ""
+                Dim DescriptionString As String = ""
                 Dim ProviderNameString As String = ""
                 If sNullToEmpty(sReader("title")) <> "" Then
                     ProviderNameString = sNullToEmpty(sReader("title")) & " " & sNullToEmpty(sReader("first_name")) & " " & sNullToEmpty(sReader("last_name"))
@@ -188,27 +188,27 @@ Partial Public Class Options
                 ' Builds one line from the non-empty parts, e.g. "12 Main St, Springfield, IL
                 ' 62701, 555-0100, Cardiology".
                 If sNullToEmpty(sReader("address_1")) <> "" Then
-                    TelecomString = TelecomString & sNullToEmpty(sReader("address_1"))
+                    DescriptionString = DescriptionString & sNullToEmpty(sReader("address_1"))
                 End If
                 If sNullToEmpty(sReader("address_2")) <> "" Then
-                    TelecomString = TelecomString & ", " & sNullToEmpty(sReader("address_2"))
+                    DescriptionString = DescriptionString & ", " & sNullToEmpty(sReader("address_2"))
                 End If
                 If sNullToEmpty(sReader("city")) <> "" Then
-                    TelecomString = TelecomString & ", " & sNullToEmpty(sReader("city"))
+                    DescriptionString = DescriptionString & ", " & sNullToEmpty(sReader("city"))
                 End If
                 If sNullToEmpty(sReader("state")) <> "" Then
-                    TelecomString = TelecomString & ", " & sNullToEmpty(sReader("state"))
+                    DescriptionString = DescriptionString & ", " & sNullToEmpty(sReader("state"))
                 End If
                 If sNullToEmpty(sReader("zip")) <> "" Then
-                    TelecomString = TelecomString & " " & sNullToEmpty(sReader("zip"))
+                    DescriptionString = DescriptionString & " " & sNullToEmpty(sReader("zip"))
                 End If
                 ' Phone values that are blank or equal to the fixed filler text are left out of
                 ' the text.
                 If sNullToEmpty(sReader("phone_1")).Trim <> "" And sNullToEmpty(sReader("phone_1")).Trim <> "__________@" Then
-                    TelecomString = TelecomString & ", " & sNullToEmpty(sReader("phone_1"))
+                    DescriptionString = DescriptionString & ", " & sNullToEmpty(sReader("phone_1"))
                 End If
                 If sNullToEmpty(sReader("description")) <> "" Then
-                    TelecomString = TelecomString & ", " & sNullToEmpty(sReader("description"))
+                    DescriptionString = DescriptionString & ", " & sNullToEmpty(sReader("description"))
                 End If
 
                 objReferral = New CCDA.ReferralObjStruct
@@ -220,7 +220,7 @@ Partial Public Class Options
                 objReferral.State = sNullToEmpty(sReader("state"))
                 objReferral.Zip = sNullToEmpty(sReader("zip"))
                 objReferral.Telephone = sNullToEmpty(sReader("phone_1"))
-                objReferral.Description = TelecomString
+                objReferral.Description = DescriptionString
 
                 aReferrals.Add(objReferral)
             End While
@@ -272,7 +272,7 @@ Partial Public Class Options
     ''' </summary>
     Private Sub GetFutureScheduledAppointments()
         Dim objFutureAppointment As CCDA.FutureAppointmentObjStruct
-        Dim ProviderName As String = ""
+        Dim DetailsString As String = ""
         Dim sReader As SqlDataReader = Nothing
         Dim sSQL As String
         Dim sFromDt As String
@@ -300,24 +300,24 @@ Partial Public Class Options
                 objFutureAppointment = New CCDA.FutureAppointmentObjStruct
                 ' Details reads name, phone, then address, e.g. "Jane Doe, 555-0100, 1 Oak Ave,
                 ' Austin, TX 78701".
-                ProviderName = sNullToEmpty(sReader("first_name")) & " " & sNullToEmpty(sReader("last_name"))
+                DetailsString = sNullToEmpty(sReader("first_name")) & " " & sNullToEmpty(sReader("last_name"))
                 If sNullToEmpty(sReader("phone1")).Trim <> "" And sNullToEmpty(sReader("phone1")).Trim <> "__________@" Then
-                    ProviderName = ProviderName & ", " & sNullToEmpty(sReader("phone1"))
+                    DetailsString = DetailsString & ", " & sNullToEmpty(sReader("phone1"))
                 End If
                 If sNullToEmpty(sReader("address1")) <> "" Then
-                    ProviderName = ProviderName & ", " & sNullToEmpty(sReader("address1"))
+                    DetailsString = DetailsString & ", " & sNullToEmpty(sReader("address1"))
                 End If
                 If sNullToEmpty(sReader("address2")) <> "" Then
-                    ProviderName = ProviderName & ", " & sNullToEmpty(sReader("address2"))
+                    DetailsString = DetailsString & ", " & sNullToEmpty(sReader("address2"))
                 End If
                 If sNullToEmpty(sReader("city")) <> "" Then
-                    ProviderName = ProviderName & ", " & sNullToEmpty(sReader("city"))
+                    DetailsString = DetailsString & ", " & sNullToEmpty(sReader("city"))
                 End If
                 If sNullToEmpty(sReader("state")) <> "" Then
-                    ProviderName = ProviderName & ", " & sNullToEmpty(sReader("state"))
+                    DetailsString = DetailsString & ", " & sNullToEmpty(sReader("state"))
                 End If
                 If sNullToEmpty(sReader("zip")) <> "" Then
-                    ProviderName = ProviderName & " " & sNullToEmpty(sReader("zip"))
+                    DetailsString = DetailsString & " " & sNullToEmpty(sReader("zip"))
                 End If
                 If sNullToEmpty(sReader("description")) <> "" Then
                     objFutureAppointment.Description = sNullToEmpty(sReader("description"))
@@ -325,7 +325,7 @@ Partial Public Class Options
                     ' A blank description still yields a labelled entry rather than an empty one.
                     objFutureAppointment.Description = "Future Appointment"
                 End If
-                objFutureAppointment.Details = ProviderName
+                objFutureAppointment.Details = DetailsString
                 objFutureAppointment.StartDate = dtNullToUNK(sReader("start_dt"))
                 aFutureScheduledAppointments.Add(objFutureAppointment)
             End While
@@ -378,21 +378,21 @@ Partial Public Class Options
                 If sReader.IsDBNull(0) Or sReader.IsDBNull(3) Or sReader.IsDBNull(4) Then
                     'No description and or no code system and or no code
                 Else
-                    Dim onTest As New CCDA.FutureTestObjStruct
-                    onTest.Description = sNullToEmpty(sReader("description"))
-                    onTest.CodeSystemName = sNullToEmpty(sReader("coding_system"))
+                    Dim oneTest As New CCDA.FutureTestObjStruct
+                    oneTest.Description = sNullToEmpty(sReader("description"))
+                    oneTest.CodeSystemName = sNullToEmpty(sReader("coding_system"))
                     ' Maps the coding_system name to its HL7 code-system OID. Any other name
                     ' leaves CodeSystem unassigned here.
                     If sNullToEmpty(sReader("coding_system")) = "CPT" Then
-                        onTest.CodeSystem = "2.16.840.1.113883.6.12"
+                        oneTest.CodeSystem = "2.16.840.1.113883.6.12"
                     ElseIf sNullToEmpty(sReader("coding_system")) = "SNOMED" Then
-                        onTest.CodeSystem = "2.16.840.1.113883.6.96"
+                        oneTest.CodeSystem = "2.16.840.1.113883.6.96"
                     ElseIf sNullToEmpty(sReader("coding_system")) = "LOINC" Then
-                        onTest.CodeSystem = "2.16.840.1.113883.6.1"
+                        oneTest.CodeSystem = "2.16.840.1.113883.6.1"
                     End If
-                    onTest.TestCode = sNullToEmpty(sReader("code"))
-                    onTest.StartDate = dtNullToUNK(sReader("test_dt"))
-                    aFutureScheduledTests.Add(onTest)
+                    oneTest.TestCode = sNullToEmpty(sReader("code"))
+                    oneTest.StartDate = dtNullToUNK(sReader("test_dt"))
+                    aFutureScheduledTests.Add(oneTest)
                 End If
             End While
             sReader.Close()

@@ -90,23 +90,23 @@ Partial Public Class Options
 
                 dr = dbHelper.ExecuteReader(gDBConnection1, CommandType.Text, sSql)
                 Do While dr.Read
-                    Dim tempProviderObj As New CCDA.ProviderObjStruct
-                    tempProviderObj.ProviderID = sNullToEmpty(dr("npi"))
-                    tempProviderObj.Name = sNullToEmpty(dr("first_name")) & " " & sNullToEmpty(dr("last_name"))
+                    Dim additionalProviderObj As New CCDA.ProviderObjStruct
+                    additionalProviderObj.ProviderID = sNullToEmpty(dr("npi"))
+                    additionalProviderObj.Name = sNullToEmpty(dr("first_name")) & " " & sNullToEmpty(dr("last_name"))
                     If sNullToEmpty(dr("phone1")).Trim <> "" And sNullToEmpty(dr("phone1")).Trim <> "__________@" Then
-                        tempProviderObj.Phone1.Telephone = sNullToEmpty(dr("phone1"))
+                        additionalProviderObj.Phone1.Telephone = sNullToEmpty(dr("phone1"))
                     End If
 
                     ' Additional providers get no address of their own; they share the office
                     ' address of the current visit.
-                    tempProviderObj.Address.OrganizationName = providerObj.Address.OrganizationName
-                    tempProviderObj.Address.Street1 = providerObj.Address.Street1
-                    tempProviderObj.Address.Street2 = providerObj.Address.Street2
-                    tempProviderObj.Address.City = providerObj.Address.City
-                    tempProviderObj.Address.State = providerObj.Address.State
-                    tempProviderObj.Address.PostalCode = providerObj.Address.PostalCode
+                    additionalProviderObj.Address.OrganizationName = providerObj.Address.OrganizationName
+                    additionalProviderObj.Address.Street1 = providerObj.Address.Street1
+                    additionalProviderObj.Address.Street2 = providerObj.Address.Street2
+                    additionalProviderObj.Address.City = providerObj.Address.City
+                    additionalProviderObj.Address.State = providerObj.Address.State
+                    additionalProviderObj.Address.PostalCode = providerObj.Address.PostalCode
 
-                    aAdditionalProviders.Add(tempProviderObj)
+                    aAdditionalProviders.Add(additionalProviderObj)
                 Loop
 
                 dr.Close()
@@ -128,7 +128,6 @@ Partial Public Class Options
         Dim sSql As String
         Dim dr As SqlDataReader = Nothing
 
-        aIADs.Clear()
         Try
             If aVisitIds.Count > 0 Then
                 Dim i As Integer
@@ -152,13 +151,13 @@ Partial Public Class Options
                             ' Example: severity "Moderate", description "Knee" and comments "worse
                             ' at night" give "Moderate Knee, worse at night". Empty comments add
                             ' nothing.
-                            Dim s As String = sNullToEmpty(dr("severity")) & " " & sNullToEmpty(dr("description"))
+                            Dim sReason As String = sNullToEmpty(dr("severity")) & " " & sNullToEmpty(dr("description"))
 
                             If sNullToEmpty(dr("overall_comments")).Trim <> "" Then
-                                s &= ", " & sNullToEmpty(dr("overall_comments"))
+                                sReason &= ", " & sNullToEmpty(dr("overall_comments"))
                             End If
 
-                            rsnObj.Description = s
+                            rsnObj.Description = sReason
                             Me.aVisitReasons.Add(rsnObj)
                             aIADs.Add(intNullToEmpty(dr("image_areas_id")))
                         End If
@@ -175,15 +174,13 @@ Partial Public Class Options
 
     ''' <summary>
     ''' Keeps at most one height, weight, systolic, diastolic and BMI entry across all visits, keyed
-    ''' by the names added to aIADs.
+    ''' by the names added to aVitalsAdded.
     ''' </summary>
     Private Sub GetVitalSigns()
         Dim sSql As String
-        Dim s As String = ""
-        Dim aIADs As New ArrayList
+        Dim aVitalsAdded As New ArrayList
         Dim dr As SqlDataReader = Nothing
 
-        aIADs.Clear()
         Try
             If aVisitIds.Count > 0 Then
                 Dim i As Integer
@@ -200,29 +197,29 @@ Partial Public Class Options
 
                     dr = dbHelper.ExecuteReader(gDBConnection1, CommandType.Text, sSql)
                     Do While dr.Read
-                        Dim intFeet As Double = 0
+                        Dim dHeightInches As Double = 0
 
                         ' IsDBNull uses column ordinals, so 1 (vital_height_feet) and 3
                         ' (vital_weight) must stay in that place in the select list above.
                         If Not dr.IsDBNull(1) Then
-                            If Not aIADs.Contains("Height") Then
+                            If Not aVitalsAdded.Contains("Height") Then
                                 Dim vsObj As New CCDA.VitalSignsObjStruct
                                 vsObj.Description = "Height"
                                 ' Height is reported in inches: 5 feet 7 inches gives 5 * 12 + 7 =
                                 ' 67, and the format "###.##" prints that as "67".
-                                intFeet = CInt(sNullToEmpty(dr("vital_height_feet"))) * 12 + CInt(Val(sNullToEmpty(dr("vital_height_inches"))))
-                                vsObj.Value = intFeet.ToString("###.##")
+                                dHeightInches = CInt(sNullToEmpty(dr("vital_height_feet"))) * 12 + CInt(Val(sNullToEmpty(dr("vital_height_inches"))))
+                                vsObj.Value = dHeightInches.ToString("###.##")
                                 vsObj.Unit = "in"
                                 vsObj.ObervationDate = dtNullToUNK(dr("visit_date"))
                                 vsObj.Code = "8302-2"
                                 vsObj.CodeSystem = "LOINC"
                                 aVitalSigns.Add(vsObj)
-                                aIADs.Add("Height")
+                                aVitalsAdded.Add("Height")
                             End If
                         End If
 
                         If Not dr.IsDBNull(3) Then
-                            If Not aIADs.Contains("Weight") Then
+                            If Not aVitalsAdded.Contains("Weight") Then
                                 Dim vsObj As New CCDA.VitalSignsObjStruct
                                 vsObj.Description = "Patient Body Weight - Measured"
                                 vsObj.Value = smallintNullToEmpty(dr("vital_weight"))
@@ -231,12 +228,12 @@ Partial Public Class Options
                                 vsObj.Code = "3141-9"
                                 vsObj.CodeSystem = "LOINC"
                                 aVitalSigns.Add(vsObj)
-                                aIADs.Add("Weight")
+                                aVitalsAdded.Add("Weight")
                             End If
                         End If
 
                         If sNullToEmpty(dr("vital_bp_part1")) <> "" Then
-                            If Not aIADs.Contains("BP Systolic") Then
+                            If Not aVitalsAdded.Contains("BP Systolic") Then
                                 Dim vsObj As New CCDA.VitalSignsObjStruct
                                 vsObj.Description = "BP Systolic"
                                 vsObj.Value = sNullToEmpty(dr("vital_bp_part1"))
@@ -245,13 +242,13 @@ Partial Public Class Options
                                 vsObj.Code = "8480-6"
                                 vsObj.CodeSystem = "LOINC"
                                 aVitalSigns.Add(vsObj)
-                                aIADs.Add("BP Systolic")
+                                aVitalsAdded.Add("BP Systolic")
                             End If
 
                         End If
 
                         If sNullToEmpty(dr("vital_bp_part2")) <> "" Then
-                            If Not aIADs.Contains("BP Diastolic") Then
+                            If Not aVitalsAdded.Contains("BP Diastolic") Then
                                 Dim vsObj As New CCDA.VitalSignsObjStruct
                                 vsObj.Description = "BP Diastolic"
                                 vsObj.Value = sNullToEmpty(dr("vital_bp_part2"))
@@ -260,12 +257,12 @@ Partial Public Class Options
                                 vsObj.Code = "8462-4"
                                 vsObj.CodeSystem = "LOINC"
                                 aVitalSigns.Add(vsObj)
-                                aIADs.Add("BP Diastolic")
+                                aVitalsAdded.Add("BP Diastolic")
                             End If
                         End If
 
                         If sNullToEmpty(dr("vital_bmi_score")) <> "" Then
-                            If Not aIADs.Contains("BMI") Then
+                            If Not aVitalsAdded.Contains("BMI") Then
                                 Dim vsObj As New CCDA.VitalSignsObjStruct
                                 vsObj.Description = "Body Mass Index Calculated"
                                 vsObj.Value = sNullToEmpty(dr("vital_bmi_score"))
@@ -275,7 +272,7 @@ Partial Public Class Options
                                 vsObj.Code = "39156-5"
                                 vsObj.CodeSystem = "LOINC"
                                 aVitalSigns.Add(vsObj)
-                                aIADs.Add("BMI")
+                                aVitalsAdded.Add("BMI")
                             End If
                         End If
 
@@ -297,11 +294,10 @@ Partial Public Class Options
     ''' or visit is kept only once.
     ''' </summary>
     Private Sub GetProcedures()
-        Dim aIADs As New ArrayList
+        Dim aProcedureDescriptions As New ArrayList
         Dim sSql As String
         Dim dr As SqlDataReader = Nothing
 
-        aIADs.Clear()
         Try
             If aVisitIds.Count > 0 Then
                 Dim i As Integer
@@ -332,7 +328,7 @@ Partial Public Class Options
                         If dr.IsDBNull(2) Or dr.IsDBNull(3) Then
                             'do nothing     
                         Else
-                            If Not aIADs.Contains(sNullToEmpty(dr("description"))) Then
+                            If Not aProcedureDescriptions.Contains(sNullToEmpty(dr("description"))) Then
                                 Dim pObj As New CCDA.ProcedureObjStruct
                                 pObj.Description = sNullToEmpty(dr("description"))
                                 pObj.StartDate = dtNullToUNK(dr("visit_date"))
@@ -350,7 +346,7 @@ Partial Public Class Options
                                 End If
 
                                 aProcedures.Add(pObj)
-                                aIADs.Add(sNullToEmpty(dr("description")))
+                                aProcedureDescriptions.Add(sNullToEmpty(dr("description")))
                             End If
                         End If
                     Loop
@@ -479,7 +475,6 @@ Partial Public Class Options
     Private Sub GetEncounterDiagnosis()
         Dim sSql As String
         Dim dr As SqlDataReader = Nothing
-        Dim strCode As Long
         Try
             sSql = "SELECT v.patient_id, pED.onset_dt, dc.description, dc.code, dc.is_icd10, pED.snomed_ct_id " & _
                 "FROM visits v, phys_exam_diagnosis pED, diagnostic_codes dC " & _
@@ -495,8 +490,7 @@ Partial Public Class Options
                     Dim eObj As New CCDA.EncounterDiagnosisObjStruct
                     eObj.Description = sNullToEmpty(dr("description"))
                     eObj.StartDate = dtNullToUNK(dr("onset_dt"))
-                    strCode = bigintNullToEmpty(dr("snomed_ct_id"))
-                    eObj.Code = strCode.ToString
+                    eObj.Code = bigintNullToEmpty(dr("snomed_ct_id")).ToString
                     eObj.CodeSystem = "2.16.840.1.113883.6.96"
                     eObj.CodeSystemName = "SNOMED-CT"
                     ' Status is always "Active" here, whatever the stored diagnosis says.

@@ -261,35 +261,35 @@ Partial Public Class CCDA
             tSubstanceAdministration.consumable.manufacturedProduct.templateId(4) = New II()
             tSubstanceAdministration.consumable.manufacturedProduct.templateId(4).root = "2.16.840.1.113883.10.20.22.4.23"
 
-            Dim manufacturedMaterial As New POCD_MT000040Material()
+            Dim manufacturedMaterial1 As New POCD_MT000040Material()
 
             ' DRAW
-            manufacturedMaterial.code = New CE()
+            manufacturedMaterial1.code = New CE()
             ' The placeholder still gets an originalText reference below. It points at cell
             ' AdministeredMed_0, which exists even when the list is empty.
             If bNoKnownMedsAdministered = True Then
-                manufacturedMaterial.code.nullFlavor = "NI"
+                manufacturedMaterial1.code.nullFlavor = "NI"
             Else
-                manufacturedMaterial.code.code = aContent(iEntryCount, 0)
-                manufacturedMaterial.code.codeSystem = "2.16.840.1.113883.6.88"
-                manufacturedMaterial.code.codeSystemName = "RxNorm"
-                manufacturedMaterial.code.displayName = aContent(iEntryCount, 2)
+                manufacturedMaterial1.code.code = aContent(iEntryCount, 0)
+                manufacturedMaterial1.code.codeSystem = "2.16.840.1.113883.6.88"
+                manufacturedMaterial1.code.codeSystemName = "RxNorm"
+                manufacturedMaterial1.code.displayName = aContent(iEntryCount, 2)
             End If
-            manufacturedMaterial.code.originalText = New ED()
-            manufacturedMaterial.code.originalText.reference = New TEL()
-            manufacturedMaterial.code.originalText.reference.value = "#AdministeredMed_" + iEntryCount.ToString()
+            manufacturedMaterial1.code.originalText = New ED()
+            manufacturedMaterial1.code.originalText.reference = New TEL()
+            manufacturedMaterial1.code.originalText.reference.value = "#AdministeredMed_" + iEntryCount.ToString()
 
             ' DRAW
-            manufacturedMaterial.name = New EN
-            ReDim manufacturedMaterial.name.Text(0)
+            manufacturedMaterial1.name = New EN
+            ReDim manufacturedMaterial1.name.Text(0)
             ' For the placeholder, the name keeps a single Nothing text slot rather than getting
             ' no Text array.
             If bNoKnownMedsAdministered = False Then
-                manufacturedMaterial.name.Text(0) = aContent(iEntryCount, 2)
+                manufacturedMaterial1.name.Text(0) = aContent(iEntryCount, 2)
             End If
 
             tSubstanceAdministration.consumable.manufacturedProduct.Item = New POCD_MT000040Material()
-            tSubstanceAdministration.consumable.manufacturedProduct.Item = manufacturedMaterial
+            tSubstanceAdministration.consumable.manufacturedProduct.Item = manufacturedMaterial1
 
 
             tSubstanceAdministration.entryRelationship = New POCD_MT000040EntryRelationship(0) {}
@@ -573,34 +573,34 @@ Partial Public Class CCDA
             oObservation.entryRelationship(0).inversionInd = True
 
 
-            Dim olayObservation As New POCD_MT000040Observation()
-            olayObservation.classCode = "OBS"
-            olayObservation.moodCode = Nothing
-            olayObservation.moodCode = x_ActMoodDocumentObservation.EVN
+            Dim oStatusObservation As New POCD_MT000040Observation()
+            oStatusObservation.classCode = "OBS"
+            oStatusObservation.moodCode = Nothing
+            oStatusObservation.moodCode = x_ActMoodDocumentObservation.EVN
             If bNoKnownAllergies = True Then
-                olayObservation.nullFlavor = "NI"
+                oStatusObservation.nullFlavor = "NI"
             End If
-            olayObservation.templateId = New II(0) {}
-            olayObservation.templateId(0) = New II()
-            olayObservation.templateId(0).root = "2.16.840.1.113883.10.20.22.4.28"
-            olayObservation.code = New CD()
+            oStatusObservation.templateId = New II(0) {}
+            oStatusObservation.templateId(0) = New II()
+            oStatusObservation.templateId(0).root = "2.16.840.1.113883.10.20.22.4.28"
+            oStatusObservation.code = New CD()
             If bNoKnownAllergies = True Then
-                olayObservation.code.nullFlavor = "NI"
+                oStatusObservation.code.nullFlavor = "NI"
             Else
-                olayObservation.code.code = "33999-4"
-                olayObservation.code.displayName = "STATUS"
-                olayObservation.code.codeSystem = "2.16.840.1.113883.6.1"
-                olayObservation.code.codeSystemName = "LOINC"
+                oStatusObservation.code.code = "33999-4"
+                oStatusObservation.code.displayName = "STATUS"
+                oStatusObservation.code.codeSystem = "2.16.840.1.113883.6.1"
+                oStatusObservation.code.codeSystemName = "LOINC"
             End If
-            olayObservation.text = New ED()
-            olayObservation.text.reference = New TEL()
-            olayObservation.text.reference.value = "#allergyStatus_" + iEntryCount.ToString()
-            olayObservation.statusCode = New CS()
-            olayObservation.statusCode.code = "completed"
+            oStatusObservation.text = New ED()
+            oStatusObservation.text.reference = New TEL()
+            oStatusObservation.text.reference.value = "#allergyStatus_" + iEntryCount.ToString()
+            oStatusObservation.statusCode = New CS()
+            oStatusObservation.statusCode.code = "completed"
 
-            olayObservation.value = New ANY(0) {}
+            oStatusObservation.value = New ANY(0) {}
 
-            olayObservation.value(0) = New CE()
+            oStatusObservation.value(0) = New CE()
             Dim oSeverityValue As New CE
             If bNoKnownAllergies = True Then
                 oSeverityValue.nullFlavor = "NI"
@@ -617,46 +617,46 @@ Partial Public Class CCDA
                     oSeverityValue.nullFlavor = "UNK"
                 End If
             End If
-            olayObservation.value(0) = oSeverityValue
+            oStatusObservation.value(0) = oSeverityValue
 
             oObservation.entryRelationship(0).Item = New Object
-            oObservation.entryRelationship(0).Item = olayObservation
+            oObservation.entryRelationship(0).Item = oStatusObservation
 
             oObservation.entryRelationship(1) = New POCD_MT000040EntryRelationship()
             oObservation.entryRelationship(1).typeCode = Nothing
             oObservation.entryRelationship(1).typeCode = x_ActRelationshipEntryRelationship.MFST
             oObservation.entryRelationship(1).inversionInd = True
 
-            Dim olayReaction As New POCD_MT000040Observation()
-            olayReaction.classCode = "OBS"
-            olayReaction.moodCode = Nothing
-            olayReaction.moodCode = x_ActMoodDocumentObservation.EVN
+            Dim oReactionObservation As New POCD_MT000040Observation()
+            oReactionObservation.classCode = "OBS"
+            oReactionObservation.moodCode = Nothing
+            oReactionObservation.moodCode = x_ActMoodDocumentObservation.EVN
             If bNoKnownAllergies = True Then
-                olayReaction.nullFlavor = "NI"
+                oReactionObservation.nullFlavor = "NI"
             End If
-            olayReaction.templateId = New II(0) {}
-            olayReaction.templateId(0) = New II()
-            olayReaction.templateId(0).root = "2.16.840.1.113883.10.20.22.4.9"
-            olayReaction.id = New II(0) {}
-            olayReaction.id(0) = New II()
-            olayReaction.id(0).root = "4adc1020-7b14-11db-9fe1-0800200c9a64"
-            olayReaction.code = New CD()
+            oReactionObservation.templateId = New II(0) {}
+            oReactionObservation.templateId(0) = New II()
+            oReactionObservation.templateId(0).root = "2.16.840.1.113883.10.20.22.4.9"
+            oReactionObservation.id = New II(0) {}
+            oReactionObservation.id(0) = New II()
+            oReactionObservation.id(0).root = "4adc1020-7b14-11db-9fe1-0800200c9a64"
+            oReactionObservation.code = New CD()
             If bNoKnownAllergies = True Then
-                olayReaction.code.nullFlavor = "NI"
+                oReactionObservation.code.nullFlavor = "NI"
             Else
-                olayReaction.code.nullFlavor = "NA" 'no codes for Allergies Reactions at this time 
+                oReactionObservation.code.nullFlavor = "NA" 'no codes for Allergies Reactions at this time 
             End If
 
-            olayReaction.text = New ED()
-            olayReaction.text.reference = New TEL()
-            olayReaction.text.reference.value = "#allergyReaction_" + iEntryCount.ToString()
-            olayReaction.statusCode = New CS()
-            olayReaction.statusCode.code = "completed"
-            olayReaction.effectiveTime = New IVL_TS()
-            olayReaction.effectiveTime = oEffectiveTime
+            oReactionObservation.text = New ED()
+            oReactionObservation.text.reference = New TEL()
+            oReactionObservation.text.reference.value = "#allergyReaction_" + iEntryCount.ToString()
+            oReactionObservation.statusCode = New CS()
+            oReactionObservation.statusCode.code = "completed"
+            oReactionObservation.effectiveTime = New IVL_TS()
+            oReactionObservation.effectiveTime = oEffectiveTime
 
-            olayReaction.value = New ANY(0) {}
-            olayReaction.value(0) = New CD()
+            oReactionObservation.value = New ANY(0) {}
+            oReactionObservation.value(0) = New CD()
             Dim oAllergyReaction As New CD
             ' There is no placeholder branch here. The empty-list row leaves columns 3 and 7 as
             ' Nothing, which VB compares equal to "", so that row gets UNK rather than NI.
@@ -667,9 +667,9 @@ Partial Public Class CCDA
             Else
                 oAllergyReaction.nullFlavor = "UNK"
             End If
-            olayReaction.value(0) = oAllergyReaction
+            oReactionObservation.value(0) = oAllergyReaction
             oObservation.entryRelationship(1).Item = New Object
-            oObservation.entryRelationship(1).Item = olayReaction
+            oObservation.entryRelationship(1).Item = oReactionObservation
 
             oAct.entryRelationship(0).Item = New POCD_MT000040Observation()
             oAct.entryRelationship(0).Item = oObservation

@@ -318,54 +318,54 @@ Partial Public Class CCDA
                 med.entryRelationship(0) = New POCD_MT000040EntryRelationship
                 med.entryRelationship(0).typeCode = Nothing
                 med.entryRelationship(0).typeCode = CDAR2.x_ActRelationshipEntryRelationship.SUBJ
-                Dim rxDrugObs As New POCD_MT000040Observation
-                rxDrugObs.classCode = "OBS"
-                rxDrugObs.moodCode = Nothing
-                rxDrugObs.moodCode = CDAR2.x_ActMoodDocumentObservation.EVN
-                rxDrugObs.templateId = New II() {New II}
-                rxDrugObs.templateId(0).root = "2.16.840.1.113883.3.88.11.32.10"
-                rxDrugObs.code = New CD
-                rxDrugObs.code.code = "73639000"
-                rxDrugObs.code.codeSystem = "2.16.840.1.113883.6.96"
-                rxDrugObs.code.codeSystemName = "SNOMED CT"
-                rxDrugObs.code.displayName = "Prescription Drug"
+                Dim templateObs1 As New POCD_MT000040Observation
+                templateObs1.classCode = "OBS"
+                templateObs1.moodCode = Nothing
+                templateObs1.moodCode = CDAR2.x_ActMoodDocumentObservation.EVN
+                templateObs1.templateId = New II() {New II}
+                templateObs1.templateId(0).root = "2.16.840.1.113883.3.88.11.32.10"
+                templateObs1.code = New CD
+                templateObs1.code.code = "73639000"
+                templateObs1.code.codeSystem = "2.16.840.1.113883.6.96"
+                templateObs1.code.codeSystemName = "SNOMED CT"
+                templateObs1.code.displayName = "Prescription Drug"
 
                 med.entryRelationship(0).Item = New CDAR2.POCD_MT000040Observation
-                med.entryRelationship(0).Item = rxDrugObs
+                med.entryRelationship(0).Item = templateObs1
 
                 med.entryRelationship(1) = New POCD_MT000040EntryRelationship
                 med.entryRelationship(1).typeCode = Nothing
                 med.entryRelationship(1).typeCode = CDAR2.x_ActRelationshipEntryRelationship.REFR
-                Dim statusObs As New POCD_MT000040Observation
-                statusObs.classCode = "OBS"
-                statusObs.moodCode = Nothing
-                statusObs.moodCode = CDAR2.x_ActMoodDocumentObservation.EVN
-                statusObs.templateId = New II() {New II}
-                statusObs.templateId(0).root = "2.16.840.1.113883.10.20.1.47"
-                statusObs.code = New CD
-                statusObs.code.code = "55561003"
-                statusObs.code.codeSystem = "2.16.840.1.113883.6.96"
-                statusObs.code.codeSystemName = "SNOMED CT"
-                statusObs.code.displayName = "Active"
+                Dim templateObs2 As New POCD_MT000040Observation
+                templateObs2.classCode = "OBS"
+                templateObs2.moodCode = Nothing
+                templateObs2.moodCode = CDAR2.x_ActMoodDocumentObservation.EVN
+                templateObs2.templateId = New II() {New II}
+                templateObs2.templateId(0).root = "2.16.840.1.113883.10.20.1.47"
+                templateObs2.code = New CD
+                templateObs2.code.code = "55561003"
+                templateObs2.code.codeSystem = "2.16.840.1.113883.6.96"
+                templateObs2.code.codeSystemName = "SNOMED CT"
+                templateObs2.code.displayName = "Active"
 
                 med.entryRelationship(1).Item = New CDAR2.POCD_MT000040Observation
-                med.entryRelationship(1).Item = statusObs
+                med.entryRelationship(1).Item = templateObs2
 
                 med.entryRelationship(2) = New POCD_MT000040EntryRelationship
                 med.entryRelationship(2).typeCode = Nothing
                 med.entryRelationship(2).typeCode = CDAR2.x_ActRelationshipEntryRelationship.REFR
-                Dim supply As New POCD_MT000040Supply
-                supply.classCode = Nothing
-                supply.classCode = CDAR2.ActClassSupply.SPLY
-                supply.moodCode = Nothing
-                supply.moodCode = CDAR2.x_DocumentSubstanceMood.EVN
-                supply.templateId = New II() {New II}
-                supply.templateId(0).root = "2.16.840.1.113883.3.88.11.32.11"
-                supply.id = New II() {New II}
-                supply.id(0).root = "d2349f15-8828-4639-b799-9b7dda285421"
+                Dim templateSup1 As New POCD_MT000040Supply
+                templateSup1.classCode = Nothing
+                templateSup1.classCode = CDAR2.ActClassSupply.SPLY
+                templateSup1.moodCode = Nothing
+                templateSup1.moodCode = CDAR2.x_DocumentSubstanceMood.EVN
+                templateSup1.templateId = New II() {New II}
+                templateSup1.templateId(0).root = "2.16.840.1.113883.3.88.11.32.11"
+                templateSup1.id = New II() {New II}
+                templateSup1.id(0).root = "d2349f15-8828-4639-b799-9b7dda285421"
 
                 med.entryRelationship(2).Item = New CDAR2.POCD_MT000040Supply
-                med.entryRelationship(2).Item = supply
+                med.entryRelationship(2).Item = templateSup1
 
 
                 ' A precondition is added only when the notes are non-blank. Inside this block NKM
